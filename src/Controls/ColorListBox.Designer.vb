@@ -1,0 +1,44 @@
+Namespace Controls
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ColorListBox
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.lstColor = New System.Windows.Forms.ListBox()
+        Me.SuspendLayout()
+        '
+        'lstColor
+        '
+        Me.lstColor.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawVariable
+        Me.lstColor.Name = "lstColor"
+        '
+        'ColorListBox
+        '
+        Me.Controls.Add(Me.lstColor)
+        Name = "ColorListBox"
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Private WithEvents lstColor As System.Windows.Forms.ListBox
+End Class
+End Namespace

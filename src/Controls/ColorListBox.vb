@@ -1,0 +1,136 @@
+Imports Autodesk.AutoCAD.Windows
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Runtime
+Imports Autodesk.AutoCAD.Colors
+
+Namespace Controls
+Public Class ColorListBox
+
+    Private m_nPreviousColor As Int64
+
+    Public Sub New()
+
+
+        InitializeComponent()
+
+    End Sub
+
+    Public Property PreviousColor() As Int64
+        Get
+            Return m_nPreviousColor
+        End Get
+        Set(ByVal Value As Int64)
+            m_nPreviousColor = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property Lines() As ListBox
+        Get
+            Return lstColor
+        End Get
+    End Property
+
+    Private Sub Color_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstColor.MouseEnter
+        ' The selection is read on entering, before a click changes it, so PreviousColor keeps the
+        ' colour held before the new pick.
+        m_nPreviousColor = SelectedColor()
+    End Sub
+
+
+    Public Event SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+
+    Private Sub Color_SelIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstColor.SelectedIndexChanged
+        RaiseEvent SelectionChanged(Me, System.EventArgs.Empty)
+    End Sub
+
+    Private Sub Color_ListBoxMeasure(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles lstColor.MeasureItem
+        ' For example, a 13 pixel font gives rows 39 \ 2 = 19 pixels high.
+        e.ItemHeight = (3 * lstColor.Font.Height) \ 2
+    End Sub
+
+
+
+    Private Sub Color_DrawItem(ByVal sender As Object, ByVal e As System.Windows.Forms.DrawItemEventArgs) Handles lstColor.DrawItem
+
+        ' Index is -1 when there is nothing to draw, as in an empty list.
+        If e.Index >= 0 Then
+
+            Dim intTextGap As Int32 = e.Bounds.Height \ 6
+
+            Dim Line As New ColorMember(CType(lstColor.Items(e.Index), ColorMember).Text, CType(lstColor.Items(e.Index), ColorMember).Index)
+
+            ' Index must fit in a Short for CShort, or an OverflowException is thrown.
+            Dim cmEntryColour As Autodesk.AutoCAD.Colors.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, CShort(Line.Index))
+
+            e.Graphics.FillRectangle(New SolidBrush(cmEntryColour.ColorValue), e.Bounds)
+
+            ' The blue border is drawn only when State equals exactly Selected, NoAccelerator and
+            ' NoFocusRect; any other combination, such as one that adds Focus, gets the white
+            ' border.
+            If Not (e.State = (DrawItemState.Selected Or DrawItemState.NoAccelerator Or DrawItemState.NoFocusRect)) Then
+
+                e.Graphics.DrawRectangle(New Pen(Brushes.White), e.Bounds)
+
+            Else
+
+                e.Graphics.DrawRectangle(New Pen(Brushes.Blue, 2.5), e.Bounds)
+
+            End If
+        End If
+
+
+    End Sub
+
+    Private Function SelectedColor() As Int64
+        If (lstColor.SelectedIndex > -1) Then
+            Return CType(lstColor.Items(lstColor.SelectedIndex), ColorMember).Index
+        Else
+            ' With no selection, PreviousColor becomes -800.
+            Return -800
+        End If
+    End Function
+
+    Private Sub KeyPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstColor.KeyPress
+        Dim I As Integer
+        I = lstColor.SelectedIndex
+        ' Each key moves the selection up one; from index 0 it becomes -1 and clears the
+        ' selection.
+        If I > -1 Then I -= 1
+        lstColor.SelectedIndex = I
+        RaiseEvent SelectionChanged(Me, System.EventArgs.Empty)
+    End Sub
+
+End Class
+
+Public Class ColorMember
+
+    Private m_strText As String
+    Private m_nIndex As Int64
+
+    Public Sub New(ByVal sText As String, ByVal nIndex As Int64)
+
+        Text = sText
+        Index = nIndex
+
+    End Sub
+
+    Public Property Text() As String
+        Get
+            Return m_strText
+        End Get
+        Set(ByVal Value As String)
+            m_strText = Value
+        End Set
+    End Property
+
+    Public Property Index() As Int64
+        Get
+            Return m_nIndex
+        End Get
+        Set(ByVal Value As Int64)
+            m_nIndex = Value
+        End Set
+    End Property
+
+End Class
+End Namespace

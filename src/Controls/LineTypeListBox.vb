@@ -1,0 +1,51 @@
+Imports RenvaVo.Resources
+
+Namespace Controls
+    Public Class LineTypeListBox
+        Public ReadOnly Property Lines As ListBox
+            Get
+                Return lstLineType
+            End Get
+        End Property
+
+        Private Sub Lines_SelectedIndexChanged(a As Object, b As EventArgs) Handles lstLineType.SelectedIndexChanged
+            ' Handlers receive Nothing as the event arguments, so they must not read e.
+            RaiseEvent SelectionChanged(Me, Nothing)
+        End Sub
+
+        Public Event SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        Private Sub Lines_GotFocus(ByVal a As Object, ByVal b As System.EventArgs) Handles lstLineType.GotFocus
+            lstLineType.DrawMode = Windows.Forms.DrawMode.OwnerDrawVariable
+        End Sub
+
+        Private Sub lstLineType_MeasureItem(a As Object, b As System.Windows.Forms.MeasureItemEventArgs) Handles lstLineType.MeasureItem
+            ' Each row takes the height of its own preview bitmap, so Bibliotheek.sniplijst must
+            ' hold one entry per list item, in the same order.
+            b.ItemHeight = Bibliotheek.sniplijst(b.Index).Bitmap.Size.Height
+        End Sub
+
+        Private Sub lstLineType_DrawItem(a As Object, b As System.Windows.Forms.DrawItemEventArgs) Handles lstLineType.DrawItem
+            With b
+                ' Rows past Bibliotheek.lijnen are left undrawn.
+                If .Index > Bibliotheek.lijnen Then
+                    Exit Sub
+                End If
+
+                If a.SelectionMode = SelectionMode.None Then
+                    .DrawBackground()
+                    Exit Sub
+                End If
+
+                If .State And DrawItemState.Selected Then
+                    .Graphics.FillRectangle(New SolidBrush(Color.AliceBlue), .Bounds)
+                    .DrawBackground()
+                End If
+                ' The preview is drawn at its native size from the row's top-left corner, without
+                ' scaling.
+                .Graphics.DrawImageUnscaled(Bibliotheek.sniplijst(.Index).Bitmap, .Bounds)
+            End With
+        End Sub
+    End Class
+
+End Namespace

@@ -1,0 +1,44 @@
+Option Compare Text
+Option Explicit On
+Imports System.Runtime.InteropServices
+Imports Autodesk.AutoCAD.Windows
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace PelneNo
+    Public Class TrayWindow
+
+        ''' <summary>
+        ''' Any exception is caught and ignored, so this call never throws to the caller.
+        ''' </summary>
+        Public Shared Sub Show()
+            Dim tb As TrayItemBubbleWindow = Nothing
+            Try
+                tb = CreateBubbleWindow()
+                tb.IconType = IconType.Information
+                tb.TipDepth = 100
+                tb.TipText = "STAGbuilder update check is running in the background"
+                tb.Title = "STAGbuilder"
+                Autodesk.AutoCAD.ApplicationServices.Application.StatusBar.TrayItems.Add(tb)
+                tb.ShowClosed()
+            Catch ex As System.Exception
+            Finally
+                ' Runs on every path, so the bubble's tray item never remains in the status bar
+                ' after Show returns.
+                Autodesk.AutoCAD.ApplicationServices.Application.StatusBar.TrayItems.Remove(tb)
+            End Try
+        End Sub
+
+        Private Shared Function CreateBubbleWindow() As TrayItemBubbleWindow
+            Dim item As TrayItemBubbleWindow = New TrayItemBubbleWindow()
+
+            ' Every bubble made here gets this handler before it is added to the tray.
+            AddHandler item.MouseDown, AddressOf item_MouseDown
+            Return item
+        End Function
+
+        Private Shared Sub item_MouseDown(ByVal sender As Object, ByVal e As System.EventArgs)
+            Dim item As TrayItemBubbleWindow = CType(sender, TrayItemBubbleWindow)
+        End Sub
+    End Class
+End Namespace
