@@ -42,9 +42,9 @@ Public Class Conversion
             ' separators and returns dError.
             sstr = Replace(sstr, ".", sKey)
             sstr = Replace(sstr, ",", sKey)
-            ' Empty or null input leaves an empty string, which fails to convert and returns
-            ' dError.
-            Return Convert.ToDouble(sstr)
+            ' Text without digits or marks leaves no text (Replace gives Nothing), which fails to
+            ' parse and returns dError.
+            Return Double.Parse(sstr)
         Catch
             Return dError
         End Try
@@ -114,7 +114,7 @@ Public Class Conversion
         ' Nothing is the default Date, which StrToDate returns for unreadable text, so an unset
         ' date prints as empty. Parts are not zero-padded, so month 3 prints as "3".
         If dtDatum <> Nothing Then
-            Dim nDay As Integer = Day(dtDatum)
+            Dim nDay As Integer = DateAndTime.Day(dtDatum)
             Dim nMonth As Integer = Month(dtDatum)
             strout = Convert.ToString(Year(dtDatum)) & "." & DblToStr(nMonth, ".", 0) & "." & DblToStr(nDay, ".", 0)
         End If
@@ -125,7 +125,7 @@ Public Class Conversion
     Public Shared Function DateToStr(ByVal dtDatum As Date, ByVal sSeparator As String) As String
         Dim strout As String = ""
         If dtDatum <> Nothing Then
-            Dim nDay As Integer = Day(dtDatum)
+            Dim nDay As Integer = DateAndTime.Day(dtDatum)
             Dim nMonth As Integer = Month(dtDatum)
             strout = Convert.ToString(Year(dtDatum)) & sSeparator & DblToStr(nMonth, ".", 0) & sSeparator & DblToStr(nDay, ".", 0)
         End If
@@ -135,7 +135,7 @@ Public Class Conversion
 
     Public Shared Function DateToStr(ByVal dtDatum As Date, ByVal sSeparator As String, ByVal sEmpty As String) As Object
         If dtDatum <> Nothing Then
-            Dim nDay As Integer = Day(dtDatum)
+            Dim nDay As Integer = DateAndTime.Day(dtDatum)
             Dim nMonth As Integer = Month(dtDatum)
             Return Convert.ToString(Year(dtDatum)) & sSeparator & DblToStr(nMonth, ".", 0) & sSeparator & DblToStr(nDay, ".", 0)
         Else
@@ -263,6 +263,41 @@ Public Class Conversion
         bmp.UnlockBits(bmpBits)
 
         Return img
+    End Function
+
+    ''' <summary>Copies nLength bytes from pSource to pDestination.</summary>
+    Private Shared Sub CopyMemory(ByVal pDestination As IntPtr, ByVal pSource As IntPtr, ByVal nLength As Integer)
+        Dim arrBytes(nLength - 1) As Byte
+        Marshal.Copy(pSource, arrBytes, 0, nLength)
+        Marshal.Copy(arrBytes, 0, pDestination, nLength)
+    End Sub
+
+    ''' <summary>
+    ''' A GDI bitmap of the given 32 bits per pixel format holding the pixels of src, which are
+    ''' first converted to WPF's Bgra32, the memory layout of GDI's 32 bpp formats.
+    ''' </summary>
+    Private Shared Function GenerateBitmapWithFormat(ByVal src As BitmapSource, ByVal format As PixelFormat) As Bitmap
+        Dim bmp As New Bitmap(src.PixelWidth, src.PixelHeight, format)
+        Dim bmpBits As BitmapData = bmp.LockBits(New Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.WriteOnly, format)
+        Dim converted As New FormatConvertedBitmap(src, System.Windows.Media.PixelFormats.Bgra32, Nothing, 0)
+        converted.CopyPixels(System.Windows.Int32Rect.Empty, bmpBits.Scan0, bmpBits.Stride * bmpBits.Height, bmpBits.Stride)
+        bmp.UnlockBits(bmpBits)
+        Return bmp
+    End Function
+
+    ''' <summary>
+    ''' A 32 bpp ARGB bitmap of an indexed (GIF) source: src is encoded as a GIF, which keeps its
+    ''' palette and transparency, and GDI reads that back.
+    ''' </summary>
+    Private Shared Function GenerateBitmapFromGif(ByVal src As BitmapSource) As Bitmap
+        Dim encoder As New GifBitmapEncoder()
+        encoder.Frames.Add(BitmapFrame.Create(src))
+        Using stream As New IO.MemoryStream()
+            encoder.Save(stream)
+            Using gif As New Bitmap(stream)
+                Return New Bitmap(gif)
+            End Using
+        End Using
     End Function
 End Class
 End Namespace

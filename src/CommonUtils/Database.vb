@@ -20,9 +20,35 @@ Public Class Database
     End Sub
     Sub New(ByVal sMdb As String, ByVal bPassword As Boolean)
     End Sub
+    ''' <summary>
+    ''' Opens the OLE DB connection to the Access file, with the password when one is given. A
+    ''' failure returns False and leaves its text in LastErrorMessage.
+    ''' </summary>
     Public Function Connect(ByVal sMdb As String, ByVal sPassword As String) As Boolean
-        Return True
+        msDatabase = sMdb
+        msPassword = sPassword
+        Try
+            Dim oBuilder As New OleDb.OleDbConnectionStringBuilder With {.Provider = "Microsoft.ACE.OLEDB.12.0", .DataSource = sMdb}
+            If sPassword <> "" Then oBuilder("Jet OLEDB:Database Password") = sPassword
+            mcnConnection = New OleDb.OleDbConnection(oBuilder.ConnectionString)
+            mcnConnection.Open()
+            Return True
+        Catch ex As Exception
+            msError = ex.Message
+            Return False
+        End Try
     End Function
+    Public Sub OpenConnection()
+        If mcnConnection.State = ConnectionState.Closed Then mcnConnection.Open()
+    End Sub
+    Public Sub CloseConnection()
+        mcnConnection.Close()
+    End Sub
+    Public ReadOnly Property LastErrorMessage As String
+        Get
+            Return msError
+        End Get
+    End Property
     ''' <summary>
     ''' Close runs first so an explicit Dispose releases the connection, and only then is
     ''' finalization suppressed.
@@ -36,7 +62,7 @@ Public Class Database
     End Sub
 
     Public Sub Close()
-
+        mcnConnection?.Close()
     End Sub
     Public ReadOnly Property Active As Boolean
         Get
@@ -240,12 +266,39 @@ Namespace CommonUtils.WebUtils
     End Function
 
 
+    ''' <summary>
+    ''' Reads one record in the style it shows, e.g. "12-13-26  09:15AM       <DIR>          docs"
+    ''' or "12-13-26  09:15AM                 1234 readme.txt" in Windows style. A record in no
+    ''' known style throws.
+    ''' </summary>
     Private Function ParseFileStructFromListRecord(ByVal data As String) As FileStruct
-        Return Nothing
+        Dim record As String = data.TrimEnd(ControlChars.Cr)
+        Dim _record As New FileStruct()
+        Select Case GuessFileListStyle(New String() {record})
+            Case FileListStyle.UnixStyle
+                _record = TryParseFileStructFromUnixStyleListRecord(record)
+            Case FileListStyle.WindowsStyle
+                _record.CreateTime = GrabNextEntry(record, " "c, 0) & " " & GrabNextEntry(record, " "c, 0)
+                Dim sSize As String = GrabNextEntry(record, " "c, 0)
+                _record.IsDirectory = (sSize = "<DIR>")
+                If Not _record.IsDirectory Then _record.Size = Long.Parse(sSize)
+                _record.Name = record
+                _record.Extension = IO.Path.GetExtension(record)
+        End Select
+        If String.IsNullOrEmpty(_record.Name) Then Throw New FormatException("Not a directory listing record: " & data)
+        Return _record
     End Function
 
+    ''' <summary>
+    ''' The style of the first record that shows one: Unix ("drwxr-xr-x ...") or Windows
+    ''' ("12-13-26  09:15AM ..."); Unknown when none does.
+    ''' </summary>
     Public Function GuessFileListStyle(ByVal recordList As String()) As FileListStyle
-
+        For Each record As String In recordList
+            If Regex.IsMatch(record, "^[\-ld][\-rwxtsST]{9}\s") Then Return FileListStyle.UnixStyle
+            If Regex.IsMatch(record, "^\d{2}-\d{2}-\d{2,4}\s+\d{2}:\d{2}") Then Return FileListStyle.WindowsStyle
+        Next
+        Return FileListStyle.Unknown
     End Function
 
     Private Function TryParseFileStructFromUnixStyleListRecord(ByVal record As String) As FileStruct
@@ -256,14 +309,28 @@ Namespace CommonUtils.WebUtils
         ' of the line, including any trailing carriage return.
         Dim _usRx As New Regex("^(?<dir>[\-ld])(?:[\-rwxt]{9})\s+\d+\s+\w+\s+\w+\s+(?<size>\d+)\s+(?<timestamp>\w+\s+\d+\s+(?:\d+:\d+|\d{4}))\s(?<name>.+)$")
         Dim mt As Match = _usRx.Match(record)
+        Dim _record As New FileStruct()
 
-
-        Return New FileStruct()
+        If mt.Success Then
+            _record.IsDirectory = (mt.Groups("dir").Value = "d")
+            _record.Size = Long.Parse(mt.Groups("size").Value)
+            _record.CreateTime = mt.Groups("timestamp").Value
+            _record.Name = mt.Groups("name").Value
+            _record.Extension = IO.Path.GetExtension(_record.Name)
+        End If
+        Return _record
     End Function
 
+    ''' <summary>
+    ''' Returns the text from startIndex up to the next separator and leaves record at the entry
+    ''' after it, e.g. "12-13-26  09:15AM  docs" gives "12-13-26" and leaves "09:15AM  docs".
+    ''' </summary>
     Private Function GrabNextEntry(ByRef record As String, ByVal separator As Char, ByVal startIndex As Integer) As String
-
-        Return Nothing
+        Dim nEnd As Integer = record.IndexOf(separator, startIndex)
+        If nEnd < 0 Then nEnd = record.Length
+        Dim sEntry As String = record.Substring(startIndex, nEnd - startIndex)
+        record = record.Substring(nEnd).TrimStart(separator)
+        Return sEntry
     End Function
 
 End Class

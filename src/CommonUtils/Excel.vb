@@ -32,8 +32,10 @@ Public Class Excel
     Public Sub Quit()
 
     End Sub
+     ''' <summary>Starts the Excel application and keeps it as ExcelObject.</summary>
      Public Function GetExcel() As Object
-
+         f_objExcel = CreateObject("Excel.Application")
+         Return f_objExcel
      End Function
 End Class
 

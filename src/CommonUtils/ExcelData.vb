@@ -55,13 +55,14 @@ Public Class ExcelData
 
             ' GetObject binds to the workbook through COM and opens it in Excel when it is not
             ' already open. Nothing in Load closes it or releases the COM objects.
-            Dim book As Excel.Workbook = CType(GetObject(sExcelPath), Excel.Workbook)
+            Dim book As ExcelApp.Excel.Workbook = CType(GetObject(sExcelPath), ExcelApp.Excel.Workbook)
             ' Only the sheet that is active when the workbook is bound gets read.
-            Dim sheet As Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
+            Dim sheet As ExcelApp.Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
 
             Dim NumberOfColumns As Integer = sheet.UsedRange.Columns.Count
             Dim NumberOfRows As Integer = sheet.UsedRange.Rows.Count
-            Dim currRow As DataRow = m_Data.NewRow()
+            ' One table column for each sheet column; the first is IsCellImage.
+            For c = 2 To NumberOfColumns : m_Data.Columns.Add() : Next
 
             Dim sUsedRange As String = sheet.UsedRange.AddressLocal
 
@@ -81,6 +82,7 @@ Public Class ExcelData
             For r = nHeaderLines To NumberOfRows - 1
 
                 obj = sheet.Rows(r + 1).Value
+                Dim currRow As DataRow = m_Data.NewRow()
                 Dim SumObj(1) As Object
                 Dim arrObj(,) As Object
                 Dim arrList As New List(Of Object())
@@ -91,7 +93,7 @@ Public Class ExcelData
 
                     Dim objCSVRow(c) As Object
 
-                    objCSVRow(c - 1) = If(CBool(arrObj(c, 1)), arrObj(c, 1), IsNull(arrObj(c, 1)))
+                    objCSVRow(c - 1) = IsNull(arrObj(1, c))
                     SumObj = arrList.ToArray
 
                     If Not objCSVRow(c - 1) Is Nothing Then
@@ -113,14 +115,11 @@ Public Class ExcelData
 
                         currRow(c - 1) = objCSVRow(c - 1)
 
-                        ' r = 0 is sheet row 1, and it never reaches the table.
-                        If r > 0 Then
-                            m_Data.Rows.Add(currRow)
-                        End If
-
                     End If
 
                 Next
+                ' r = 0 is sheet row 1, and it never reaches the table.
+                If r > 0 Then m_Data.Rows.Add(currRow)
             Next
             Return True
         Catch ex As Exception
@@ -155,15 +154,16 @@ Public Class ExcelData
             End With
             m_Data.Columns.Add(CellItemType)
 
-            Dim book As Excel.Workbook = CType(GetObject(sExcelPath), Excel.Workbook)
-            Dim sheet As Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
+            Dim book As ExcelApp.Excel.Workbook = CType(GetObject(sExcelPath), ExcelApp.Excel.Workbook)
+            Dim sheet As ExcelApp.Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
 
             Dim NumberOfColumns As Integer = sheet.UsedRange.Columns.Count
             ' A positive nMaxrows caps the last row. nStartRow = 5 and nMaxrows = 10 give 14, so r
             ' stops at 13 and sheet row 14 is the last one read. Zero or less reads the whole used
             ' range. nStartRow is used only in this sum.
             Dim NumberOfRows As Integer = If(nMaxrows > 0, nStartRow - 1 + nMaxrows, sheet.UsedRange.Rows.Count)
-            Dim currRow As DataRow = m_Data.NewRow()
+            ' One table column for each sheet column; the first is IsCellImage.
+            For c = 2 To NumberOfColumns : m_Data.Columns.Add() : Next
 
             Dim sUsedRange As String = sheet.UsedRange.AddressLocal
 
@@ -179,6 +179,7 @@ Public Class ExcelData
             For r = nHeaderLines To NumberOfRows - 1
 
                 obj = sheet.Rows(r + 1).Value
+                Dim currRow As DataRow = m_Data.NewRow()
                 Dim SumObj(1) As Object
                 Dim arrObj(,) As Object
                 Dim arrList As New List(Of Object())
@@ -189,7 +190,7 @@ Public Class ExcelData
 
                     Dim objCSVRow(c) As Object
 
-                    objCSVRow(c - 1) = If(CBool(arrObj(c, 1)), arrObj(c, 1), IsNull(arrObj(c, 1)))
+                    objCSVRow(c - 1) = IsNull(arrObj(1, c))
                     SumObj = arrList.ToArray
 
                     If Not objCSVRow(c - 1) Is Nothing Then
@@ -211,13 +212,10 @@ Public Class ExcelData
 
                         currRow(c - 1) = objCSVRow(c - 1)
 
-                        If r > 0 Then
-                            m_Data.Rows.Add(currRow)
-                        End If
-
                     End If
 
                 Next
+                If r > 0 Then m_Data.Rows.Add(currRow)
             Next
             Return True
         Catch ex As Exception

@@ -23,7 +23,7 @@ Public Class ColorEditor
     ''' Closes the property-grid drop-down as soon as a color is picked. When no editor service has
     ''' been set, the selection still changes but nothing closes.
     ''' </summary>
-    Private Sub ColorChanged(ByVal nIndex As Long, ByVal nWeight As Long) Handles lwColor.SelectionChanged
+    Private Sub ColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lwColor.SelectionChanged
         If Not EditorService Is Nothing Then
 
             EditorService.CloseDropDown()

@@ -5,7 +5,7 @@ Public Class DimArrowheads
     Private ArrowheadNames() As String
 
     ''' <summary>
-    ''' Passes the combo's Tag, not the selected item.
+    ''' Passes the selected item's arrowhead name, kept in the combo's Tag.
     ''' </summary>
     Event SelectedIndexChanged(value As Object)
 
@@ -16,11 +16,14 @@ Public Class DimArrowheads
         InitializeComponent()
 
         ' Add any initialization after the InitializeComponent() call.
+        ArrowheadNames = {"", "_CLOSEDBLANK", "_CLOSED", "_DOT", "_ARCHTICK", "_OBLIQUE", "_OPEN", "_ORIGIN", "_ORIGIN2", "_OPEN90",
+            "_OPEN30", "_DOTSMALL", "_DOTBLANK", "_SMALL", "_BOXBLANK", "_BOXFILLED", "_DATUMBLANK", "_DATUMFILLED", "_INTEGRAL", "_NONE"}
 
     End Sub
 
     Private Sub SelectedIndexChange(sender As Object, e As EventArgs) Handles lstArrowHead.SelectedIndexChanged
         If lstArrowHead.SelectedIndex > -1 Then
+            lstArrowHead.Tag = ArrowheadNames(CInt(lstArrowHead.SelectedItem))
             RaiseEvent SelectedIndexChanged(lstArrowHead.Tag)
         End If
 

@@ -4,7 +4,7 @@ Public Class HatchPatternPreview
     Private m_Height As Integer
     Private m_sHatch As String
     Private m_sPath As String
-    Private m_Lib As HashSet(Of RenvaVo.Components.HatchDefinition)
+    Private m_Lib As HashSet(Of RenvaVo.Components.Controls.HatchDefinition)
 
     Public Property sHatch As String
         Get

@@ -31,7 +31,7 @@ Partial Class LineTypeEditor
         Me.lwLineType.Anchor = CType((((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Bottom) _
             Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.lwLineType.FormattingEnabled = True
+        Me.lwLineType.Lines.FormattingEnabled = True
         Me.lwLineType.Location = New System.Drawing.Point(0, 0)
         Me.lwLineType.Margin = New System.Windows.Forms.Padding(1)
         Me.lwLineType.Name = "lwLineType"

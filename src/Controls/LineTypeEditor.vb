@@ -25,8 +25,8 @@ Public Class LineTypeEditor
 
     Private Sub lnType_Resize(ByVal newWidth As Long, ByVal newHeight As Long)
 
-        lwLineType.ItemHeight = 14
-        lwLineType.Columns = 1
+        lwLineType.Lines.ItemHeight = 14
+        lwLineType.Lines.MultiColumn = False
 
     End Sub
 End Class

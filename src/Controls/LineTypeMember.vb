@@ -54,7 +54,8 @@ Namespace Controls
         End Property
 
         ''' <summary>
-        ''' Only the path decides the result. For "rel\7", File is "7", Naam is "Relative" and
+        ''' Bitmap is lWidth x lHeight: the picture in sFile scaled, or blank where there is no such
+        ''' file. The path decides the rest. For "rel\7", File is "7", Naam is "Relative" and
         ''' Omschrijving is "Lijn  - 07". Index is left at 0 here.
         ''' </summary>
         Public Sub New(ByVal sFile As String, ByVal lWidth As Integer, ByVal lHeight As Integer)
@@ -63,6 +64,13 @@ Namespace Controls
             Dim aTmp As Array
             Dim lineIndex As Integer
 
+            If System.IO.File.Exists(sFile) Then
+                Using picture As Image = Image.FromFile(sFile)
+                    _bmpLijntype = New Bitmap(picture, lWidth, lHeight)
+                End Using
+            Else
+                _bmpLijntype = New Bitmap(lWidth, lHeight)
+            End If
             sTmp = (System.IO.Path.GetDirectoryName(sFile))
             _sFile = Trim(Replace(sFile, Trim(sTmp) & "\", ""))
             aTmp = Split(sFile, "\")

@@ -88,6 +88,22 @@ Public Class LineWeightListBox
         End Using
     End Sub
 
+    ''' <summary>
+    ''' The lineweights in hundredths of a millimetre, in the order of the members' indexes.
+    ''' </summary>
+    Private Shared ReadOnly LineWeightValues() As Integer = {0, 5, 9, 13, 15, 18, 20, 25, 30, 35, 40, 50, 53, 60, 70, 80, 90, 100, 106, 120, 140, 158, 200, 211}
+
+    Friend Shared Function LWIndexToWeight(ByVal index As Integer) As LineWeight
+        Return CType(LineWeightValues(index), LineWeight)
+    End Function
+
+    ''' <summary>
+    ''' The weight in hundredths of a millimetre.
+    ''' </summary>
+    Friend Shared Function LWWeightToValue(ByVal weight As LineWeight) As Long
+        Return CLng(weight)
+    End Function
+
 End Class
 
 ''' <summary>

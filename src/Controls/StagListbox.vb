@@ -100,12 +100,8 @@ Public Class StagListbox
         MyBase.WndProc(m)
     End Sub
 
-    ''' <summary>
-    ''' Needs both a parent and a grandparent; the control passed is whatever Parent.Parent.Controls
-    ''' holds under the sender's name.
-    ''' </summary>
     Private Sub lst_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstList.SelectedIndexChanged
-        RaiseEvent SelectedIndexChanged(CType(Me.Parent.Parent.Controls(sender.Name), StagListbox))
+        RaiseEvent SelectedIndexChanged(Me)
     End Sub
 
 #End Region

@@ -16,7 +16,7 @@ Public Class TextStyle
 
     End Sub
 
-    Private Sub lstTextStyle_SelectedIndexChanged(sender As Object, e As EventArgs)
+    Private Sub lstTextStyle_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstTextStyle.SelectedIndexChanged
         ' Forwards the original sender unchanged, so the host sees the event's source rather than
         ' this control.
         RaiseEvent SelectedTextStyle(DirectCast(sender, Object))

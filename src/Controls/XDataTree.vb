@@ -11,6 +11,6 @@ Namespace Controls
             End Get
         End Property
 
-        Private m_XData As System.Collections.SortedList
+        Private m_XData As New System.Collections.SortedList
     End Class
 End Namespace

@@ -416,22 +416,18 @@ Namespace PelneNo
 
 
         ''' <summary>
-        ''' Collects the ids of direct entries of the named objects dictionary whose class is cls or
-        ''' derives from it. Nested dictionaries are not searched. When nothing matches, an empty
-        ''' collection comes back, never Nothing.
+        ''' Collects the ids of the drawing's live objects whose class is cls or derives from it. When
+        ''' nothing matches, an empty collection comes back, never Nothing.
         ''' </summary>
         Public Shared Function GetObjectsOfType(ByRef acDatabase As acDbServ.Database, ByVal cls As RXClass) As acDbServ.ObjectIdCollection
             Dim ids As New acDbServ.ObjectIdCollection()
-            ' Opened outside any transaction. The Using closes the dictionary again, so it must
-            ' not be kept past this block.
-            Using table As acDbServ.DBDictionary = DirectCast(acDatabase.NamedObjectsDictionaryId.Open(acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
-                Dim newIds = From entry As acDbServ.DBDictionaryEntry In table
-                             Where entry.Value.ObjectClass.IsDerivedFrom(cls)
-                             Select entry.Value
-                For Each id As acDbServ.ObjectId In newIds
+            Dim id As acDbServ.ObjectId
+            ' Every handle the drawing has handed out is tried, so no table or dictionary is missed.
+            For nHandle As Long = 1 To acDatabase.Handseed.Value - 1
+                If acDatabase.TryGetObjectId(New acDbServ.Handle(nHandle), id) AndAlso Not id.IsErased AndAlso id.ObjectClass.IsDerivedFrom(cls) Then
                     ids.Add(id)
-                Next
-            End Using
+                End If
+            Next
 
             Return ids
         End Function
@@ -1306,7 +1302,7 @@ Namespace PelneNo
 
         ''' <summary>
         ''' Erases lines whose two ends coincide and polylines whose vertices collapse onto one
-        ''' point. Only curves returned by GetObjectsOfType are examined.
+        ''' point.
         ''' </summary>
         Public Shared Sub ZeroLengthCurves(ByRef acDatabase As acDbServ.Database)
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()

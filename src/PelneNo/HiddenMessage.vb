@@ -109,9 +109,7 @@ Public Class HiddenMessage
 
         ' First throws when nothing matches, including on an empty list. An element without an id
         ' attribute fails on Value. Both cases end in ErrorHandler.
-        elHiddenDialog = (From el In m_elHiddenMessages.Elements _
-                          Where el.Attribute("id").Value = sID _
-                          Select el).First
+        elHiddenDialog = FindHiddenDialog(sID)
 
         m_sID = elHiddenDialog.Attribute("id").Value
         m_sTitle = elHiddenDialog.Attribute("title").Value
@@ -144,6 +142,13 @@ ErrorHandler:
 
     End Sub
 
+    ' The query stands apart from Load, because On Error is not allowed beside a query.
+    Private Shared Function FindHiddenDialog(ByVal sID As String) As XElement
+        Return (From el In m_elHiddenMessages.Elements _
+                Where el.Attribute("id").Value = sID _
+                Select el).First
+    End Function
+
     '---------------------------
     Public Sub Save()
         Dim bFound As Boolean
@@ -158,8 +163,8 @@ ErrorHandler:
             If elHiddenDialog.Attribute("id").Value = m_sID Then
                 ' An existing entry gets only result and choice. Title, category and application
                 ' keep their first stored values.
-                elHiddenDialog.Attribute("result").Value = m_iResult.ToString
-                elHiddenDialog.Attribute("choice").Value = m_iChoice.ToString
+                elHiddenDialog.Attribute("result").Value = If(m_iResult <> 0, "T", "F")
+                elHiddenDialog.Attribute("choice").Value = If(m_iChoice <> 0, "T", "F")
                 bFound = True
                 Exit For
             End If
@@ -173,8 +178,8 @@ ErrorHandler:
             elNewHiddenDialog.Add(New XAttribute("title", m_sTitle))
             elNewHiddenDialog.Add(New XAttribute("category", m_sCategory))
             elNewHiddenDialog.Add(New XAttribute("application", m_sApplication))
-            elNewHiddenDialog.Add(New XAttribute("result", m_iResult.ToString))
-            elNewHiddenDialog.Add(New XAttribute("choice", m_iChoice.ToString))
+            elNewHiddenDialog.Add(New XAttribute("result", If(m_iResult <> 0, "T", "F")))
+            elNewHiddenDialog.Add(New XAttribute("choice", If(m_iChoice <> 0, "T", "F")))
             m_elHiddenMessages.Add(elNewHiddenDialog)
         End If
 
@@ -196,7 +201,7 @@ ErrorHandler:
         Dim sConfigFile As String
 
         sDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        sConfigFile = "\RenvaVo"
+        sConfigFile = System.IO.Path.DirectorySeparatorChar & "RenvaVo"
 
         sDirectory = sDirectory + sConfigFile
 

@@ -20,6 +20,13 @@ Public Class INI
         ' Constructor
     End Sub
 
+    ''' <summary>
+    ''' Reads the given file instead of RenvaVo.XML in GetRenvaVo_INI_Directory.
+    ''' </summary>
+    Sub New(ByVal sFullPath As String)
+        m_sFullPath = sFullPath
+    End Sub
+
 #End Region
 
 
@@ -32,7 +39,7 @@ Public Class INI
 
         strFile = "RenvaVo.XML"
 
-        m_sFullPath = System.IO.Path.Combine(RenvaVoConnection.GetRenvaVo_INI_Directory(), strFile)
+        If m_sFullPath Is Nothing Then m_sFullPath = System.IO.Path.Combine(RenvaVoConnection.GetRenvaVo_INI_Directory(), strFile)
 
         'Read the INI file
         If System.IO.File.Exists(m_sFullPath) Then

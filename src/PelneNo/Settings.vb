@@ -36,38 +36,38 @@ Namespace PelneNo
             If Not File.Exists(MainPath & RenvaVoResources.sIniFile_Factory_Data) Then Exit Sub
             Dim cIni As New INI(MainPath & RenvaVoResources.sIniFile_Factory_Data)
 
-            sMenuPath = cIni.GetString(RenvaVoResources.sSectionRegistry, RenvaVoResources.skeyMenuPath, RenvaVoResources.skeyMenuPathDef)
+            sMenuPath = cIni.GetValue(RenvaVoResources.sSectionRegistry, RenvaVoResources.skeyMenuPath, RenvaVoResources.skeyMenuPathDef)
 			' The menu file path read above is relative to ModulePath; cIni is replaced here, so
 			' every later read, including SetSupportFiles, uses the menu file, not the factory
 			' file.
 			cIni = New INI(ModulePath & sMenuPath)
 
             ' Each value is read from a section and key with the same name.
-            sMainMenuName = cIni.GetString(RenvaVoResources.skeyMainMenuName, RenvaVoResources.skeyMainMenuName, RenvaVoResources.skeyMainMenuNameDef)
-            sMainMenuGroup = cIni.GetString(RenvaVoResources.skeyMainMenuGroup, RenvaVoResources.skeyMainMenuGroup, RenvaVoResources.skeyMainMenuGroupDef)
-            sMainMenuNameFull = cIni.GetString(RenvaVoResources.skeyMainMenuNameFull, RenvaVoResources.skeyMainMenuNameFull, RenvaVoResources.skeyMainMenuNameFullDef)
+            sMainMenuName = cIni.GetValue(RenvaVoResources.skeyMainMenuName, RenvaVoResources.skeyMainMenuName, RenvaVoResources.skeyMainMenuNameDef)
+            sMainMenuGroup = cIni.GetValue(RenvaVoResources.skeyMainMenuGroup, RenvaVoResources.skeyMainMenuGroup, RenvaVoResources.skeyMainMenuGroupDef)
+            sMainMenuNameFull = cIni.GetValue(RenvaVoResources.skeyMainMenuNameFull, RenvaVoResources.skeyMainMenuNameFull, RenvaVoResources.skeyMainMenuNameFullDef)
             ' The variable name is built from the name just read, so it changes with the menu
             ' file.
             sMainMenuVariable = RenvaVoResources.skeyMainMenuVariableName & sMainMenuName
 
-            sToolsMenuName = cIni.GetString(RenvaVoResources.skeyToolsMenuName, RenvaVoResources.skeyToolsMenuName, RenvaVoResources.skeyToolsMenuNameDef)
-            sToolsMenuGroup = cIni.GetString(RenvaVoResources.skeyToolsMenuGroup, RenvaVoResources.skeyToolsMenuGroup, RenvaVoResources.skeyToolsMenuGroupDef)
-            sToolsMenuNameFull = cIni.GetString(RenvaVoResources.skeyToolsMenuNameFull, RenvaVoResources.skeyToolsMenuNameFull, RenvaVoResources.skeyToolsMenuNameFullDef)
+            sToolsMenuName = cIni.GetValue(RenvaVoResources.skeyToolsMenuName, RenvaVoResources.skeyToolsMenuName, RenvaVoResources.skeyToolsMenuNameDef)
+            sToolsMenuGroup = cIni.GetValue(RenvaVoResources.skeyToolsMenuGroup, RenvaVoResources.skeyToolsMenuGroup, RenvaVoResources.skeyToolsMenuGroupDef)
+            sToolsMenuNameFull = cIni.GetValue(RenvaVoResources.skeyToolsMenuNameFull, RenvaVoResources.skeyToolsMenuNameFull, RenvaVoResources.skeyToolsMenuNameFullDef)
             sToolsMenuVariable = RenvaVoResources.skeyToolsMenuVariableName & sToolsMenuName
 
-            sRenvaVoLisp = cIni.GetString(RenvaVoResources.skeyRenvaVoLisp, RenvaVoResources.skeyRenvaVoLisp, RenvaVoResources.skeyRenvaVoLispDef)
+            sRenvaVoLisp = cIni.GetValue(RenvaVoResources.skeyRenvaVoLisp, RenvaVoResources.skeyRenvaVoLisp, RenvaVoResources.skeyRenvaVoLispDef)
 
-            sFontName = cIni.GetString(RenvaVoResources.skeyFontName, RenvaVoResources.skeyFontName, RenvaVoResources.skeyFontNameDef)
-            sFontFile = cIni.GetString(RenvaVoResources.skeyFontFile, RenvaVoResources.skeyFontFile, RenvaVoResources.skeyFontFileDef)
+            sFontName = cIni.GetValue(RenvaVoResources.skeyFontName, RenvaVoResources.skeyFontName, RenvaVoResources.skeyFontNameDef)
+            sFontFile = cIni.GetValue(RenvaVoResources.skeyFontFile, RenvaVoResources.skeyFontFile, RenvaVoResources.skeyFontFileDef)
             ' The text style is looked up under the font name, so renaming the font in the menu
             ' file also changes which style GetTextStyle finds.
             sTextStyleName = sFontName
 
-            sHelpFile = cIni.GetString(RenvaVoResources.skeyHelpFile, RenvaVoResources.skeyHelpFile, RenvaVoResources.skeyHelpFileDef)
+            sHelpFile = cIni.GetValue(RenvaVoResources.skeyHelpFile, RenvaVoResources.skeyHelpFile, RenvaVoResources.skeyHelpFileDef)
             ' Only the help folder is prefixed with MainPath; HelpFile is kept as read.
-            sHelpPath = MainPath & cIni.GetString(RenvaVoResources.skeyHelpPath, RenvaVoResources.skeyHelpPath, RenvaVoResources.skeyHelpPathDef)
+            sHelpPath = MainPath & cIni.GetValue(RenvaVoResources.skeyHelpPath, RenvaVoResources.skeyHelpPath, RenvaVoResources.skeyHelpPathDef)
 
-            sOwner = cIni.GetString(RenvaVoResources.skeyOwner, RenvaVoResources.skeyOwner, RenvaVoResources.skeyOwnerDef)
+            sOwner = cIni.GetValue(RenvaVoResources.skeyOwner, RenvaVoResources.skeyOwner, RenvaVoResources.skeyOwnerDef)
 
             ' Each Load resets the remembered folders to ";" and drops earlier choices.
             sLastSelectedHatchFolder = ";"
@@ -82,11 +82,11 @@ Namespace PelneNo
         End Sub
 
         Public Shared Sub SetSupportFiles(cIni As INI)
-            sSupportPath = cIni.GetString(RenvaVoResources.skeySupportPath, RenvaVoResources.skeySupportPath, String.Empty)
-            sLinetypePath = cIni.GetString(RenvaVoResources.skeyLinetypeFiles, RenvaVoResources.skeyLinetypeFiles, String.Empty)
-            sBlockPath = cIni.GetString(RenvaVoResources.skeyBlockFiles, RenvaVoResources.skeyBlockFiles, String.Empty)
-            sHatchPatternPath = cIni.GetString(RenvaVoResources.skeyHatchPatternFiles, RenvaVoResources.skeyHatchPatternFiles, String.Empty)
-            sDWPPath = cIni.GetString(RenvaVoResources.skeyDWPFiles, RenvaVoResources.skeyDWPFiles, String.Empty)
+            sSupportPath = cIni.GetValue(RenvaVoResources.skeySupportPath, RenvaVoResources.skeySupportPath, String.Empty)
+            sLinetypePath = cIni.GetValue(RenvaVoResources.skeyLinetypeFiles, RenvaVoResources.skeyLinetypeFiles, String.Empty)
+            sBlockPath = cIni.GetValue(RenvaVoResources.skeyBlockFiles, RenvaVoResources.skeyBlockFiles, String.Empty)
+            sHatchPatternPath = cIni.GetValue(RenvaVoResources.skeyHatchPatternFiles, RenvaVoResources.skeyHatchPatternFiles, String.Empty)
+            sDWPPath = cIni.GetValue(RenvaVoResources.skeyDWPFiles, RenvaVoResources.skeyDWPFiles, String.Empty)
 
             ' Missing keys read as empty, so the segments stay in place: support "C:\S" with only
             ' linetypes "C:\L" gives "C:\S;C:\L;;;". sSupportPath is reread first, so repeated

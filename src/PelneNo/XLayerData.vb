@@ -127,7 +127,7 @@ Public Class XLayerData
     ''' </summary>
     Public Sub Read()
         'Read layer xdata
-        oXData = New XData(oLayer.XData)
+        oXData = New XData(oLayer, XData.xDataApp)
         Dim oLayerCode As RenvaVo.Components.PelneNo.LayerCode
         ' The owner comes from the Reeks part of the layer name, not from the xdata.
         oLayerCode = New RenvaVo.Components.PelneNo.LayerCode(oLayer.Name)

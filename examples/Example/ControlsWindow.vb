@@ -1,0 +1,4 @@
+Module ControlsWindow
+    Sub Run()
+    End Sub
+End Module
