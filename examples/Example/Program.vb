@@ -9,7 +9,7 @@ Module Program
 
     Sub Main(args As String())
         If args.Length > 0 AndAlso args(0) = "--controls" Then
-            ControlsWindow.Run()
+            ControlsWindow.Run(args)
         Else
             RunDrawing()
         End If

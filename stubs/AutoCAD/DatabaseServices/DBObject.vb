@@ -177,7 +177,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum DxfCode
         Text = 1
         HardPointerId = 340
-        ExtendedDataAsciiString = 1000
         ExtendedDataRegAppName = 1001
     End Enum
 
