@@ -301,6 +301,21 @@ Public Class PelneNoTests
         Utils.SetEnvironmentVariable("CMDECHO", "1")
         Utils.StagSendCommand("_ZOOM _E ", True, False)
         Assert.Equal({"^C^C (setvar ""CMDECHO"" 0) ", "_ZOOM _E ", "(setvar ""CMDECHO"" 1) "}, doc.SentToExecute)
+
+        ' The async form sends through the active form's thread (the README's window manager
+        ' makes a shown form active).
+        doc.SentToExecute.Clear()
+        Using f As New Form()
+            f.Show()
+            f.Activate()
+            For i As Integer = 1 To 250
+                If Form.ActiveForm Is f Then Exit For
+                System.Windows.Forms.Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Next
+            Utils.StagSendCommandAsync("_REGEN ", False, False)
+        End Using
+        Assert.Equal({"_REGEN ", "(setvar ""CMDECHO"" 1) "}, doc.SentToExecute)
     End Sub
 
     <Fact>
