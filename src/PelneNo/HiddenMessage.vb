@@ -201,7 +201,7 @@ ErrorHandler:
         Dim sConfigFile As String
 
         sDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        sConfigFile = System.IO.Path.DirectorySeparatorChar & "RenvaVo"
+        sConfigFile = "\RenvaVo"
 
         sDirectory = sDirectory + sConfigFile
 
