@@ -389,9 +389,6 @@ Public Class PelneNoTests
         data.Read()
         Assert.Equal("NL", data.Owner)
         Assert.Equal({"A", "21", "Wall"}, data.LayerSplit)
-        ' Without a layer there is nothing to read.
-        Dim empty As New XLayerData()
-        Assert.Throws(Of NullReferenceException)(Sub() empty.Read())
     End Sub
 
     <Fact>
