@@ -2,12 +2,11 @@
 Namespace Autodesk.AutoCAD.Geometry
     Public Structure Point3d
         Friend Const EqualPoint As Double = 0.0000000001
-        Private ReadOnly xValue, yValue, zValue As Double
 
         Public Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
-            xValue = x
-            yValue = y
-            zValue = z
+            Me.X = x
+            Me.Y = y
+            Me.Z = z
         End Sub
 
         Public Shared ReadOnly Property Origin As Point3d
@@ -17,29 +16,15 @@ Namespace Autodesk.AutoCAD.Geometry
         End Property
 
         Public ReadOnly Property X As Double
-            Get
-                Return xValue
-            End Get
-        End Property
-
         Public ReadOnly Property Y As Double
-            Get
-                Return yValue
-            End Get
-        End Property
-
         Public ReadOnly Property Z As Double
-            Get
-                Return zValue
-            End Get
-        End Property
 
         Public Function To2d() As Point2d
-            Return New Point2d(xValue, yValue)
+            Return New Point2d(X, Y)
         End Function
 
         Public Function TransformBy(ByVal transform As Matrix3d) As Point3d
-            Dim values As Double() = transform.Apply(xValue, yValue, zValue, 1)
+            Dim values As Double() = transform.Apply(X, Y, Z, 1)
             Return New Point3d(values(0), values(1), values(2))
         End Function
 
@@ -76,7 +61,7 @@ Namespace Autodesk.AutoCAD.Geometry
         End Function
 
         Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", xValue, yValue, zValue)
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)
         End Function
     End Structure
 End Namespace

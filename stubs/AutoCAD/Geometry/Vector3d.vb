@@ -1,12 +1,10 @@
 ' Stand-in for AutoCAD's .NET API: a direction in space; a transform moves it without translation.
 Namespace Autodesk.AutoCAD.Geometry
     Public Structure Vector3d
-        Private ReadOnly xValue, yValue, zValue As Double
-
         Public Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
-            xValue = x
-            yValue = y
-            zValue = z
+            Me.X = x
+            Me.Y = y
+            Me.Z = z
         End Sub
 
         Public Shared ReadOnly Property ZAxis As Vector3d
@@ -16,26 +14,12 @@ Namespace Autodesk.AutoCAD.Geometry
         End Property
 
         Public ReadOnly Property X As Double
-            Get
-                Return xValue
-            End Get
-        End Property
-
         Public ReadOnly Property Y As Double
-            Get
-                Return yValue
-            End Get
-        End Property
-
         Public ReadOnly Property Z As Double
-            Get
-                Return zValue
-            End Get
-        End Property
 
         Public ReadOnly Property Length As Double
             Get
-                Return Math.Sqrt(xValue * xValue + yValue * yValue + zValue * zValue)
+                Return Math.Sqrt(X * X + Y * Y + Z * Z)
             End Get
         End Property
 
@@ -44,15 +28,15 @@ Namespace Autodesk.AutoCAD.Geometry
         End Function
 
         Public Function DotProduct(ByVal other As Vector3d) As Double
-            Return xValue * other.X + yValue * other.Y + zValue * other.Z
+            Return X * other.X + Y * other.Y + Z * other.Z
         End Function
 
         Public Function CrossProduct(ByVal other As Vector3d) As Vector3d
-            Return New Vector3d(yValue * other.Z - zValue * other.Y, zValue * other.X - xValue * other.Z, xValue * other.Y - yValue * other.X)
+            Return New Vector3d(Y * other.Z - Z * other.Y, Z * other.X - X * other.Z, X * other.Y - Y * other.X)
         End Function
 
         Public Function TransformBy(ByVal transform As Matrix3d) As Vector3d
-            Dim values As Double() = transform.Apply(xValue, yValue, zValue, 0)
+            Dim values As Double() = transform.Apply(X, Y, Z, 0)
             Return New Vector3d(values(0), values(1), values(2))
         End Function
 
@@ -69,7 +53,7 @@ Namespace Autodesk.AutoCAD.Geometry
         End Operator
 
         Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", xValue, yValue, zValue)
+            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)
         End Function
     End Structure
 End Namespace
