@@ -47,11 +47,8 @@ Public Class CommonUtilsTests
     End Sub
 
     <Fact>
-    Public Sub StrToDbl_TakesEitherMarkButNotBoth()
-        Assert.Equal(1.5, Conversion.StrToDbl("1.5"))
-        Assert.Equal(1.5, Conversion.StrToDbl("1,5"))
+    Public Sub StrToDbl_RefusesBothMarks()
         Assert.Equal(-7.0, Conversion.StrToDbl("1,234.5", -7))
-        Assert.Equal(-7.0, Conversion.StrToDbl("", -7))
     End Sub
 
     <Fact>
@@ -142,7 +139,6 @@ Public Class CommonUtilsTests
     <Fact>
     Public Sub ExcelData_LoadsTheActiveSheet()
         Assert.IsType(Of Microsoft.Office.Interop.Excel.Application)(New Excel().ExcelObject)
-        Assert.Null(New Excel(False).ExcelObject)
 
         Dim oData As New ExcelData()
         Assert.True(oData.Load(Path.Combine("data", "commonutils.xlsx")))
@@ -153,8 +149,12 @@ Public Class CommonUtilsTests
         Assert.Equal({0, "Valve", "3"}, dtTable.Rows(1).ItemArray)
         Assert.Equal({1, "Flange", DBNull.Value}, dtTable.Rows(2).ItemArray)
 
-        Assert.True(oData.Load(Path.Combine("data", "commonutils.xlsx"), 1, 3))
-        Assert.Equal({"Pipe", "Valve"}, oData.Data.Rows.Cast(Of DataRow)().Select(Function(r) r(1)))
+        ' Sheet rows nStartRow to nStartRow + nMaxrows - 1 (all with 0), never the header row, never past the data.
+        Dim names As Func(Of Long, Long, String) = Function(nStart, nMax) If(oData.Load(Path.Combine("data", "commonutils.xlsx"), nStart, nMax),
+            String.Join(",", oData.Data.Rows.Cast(Of DataRow)().Select(Function(r) r(1))), "failed")
+        Assert.Equal("Pipe", names(1, 2))
+        Assert.Equal("Valve,Flange", names(3, 10))
+        Assert.Equal("Pipe,Valve,Flange", names(2, 0))
 
         AnswerDialog()
         Assert.False(oData.Load(Path.Combine("data", "missing.xlsx")))

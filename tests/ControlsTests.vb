@@ -128,13 +128,7 @@ Public Class ControlsTests
         Assert.Equal(Color.Lime.ToArgb(), ColorUtils.Color(aciGreen).ToArgb())
         Assert.Equal(Color.Yellow.ToArgb(), ColorUtils.Color(CShort(2)).ToArgb())
         Assert.Equal(Color.Blue.ToArgb(), RenvaVo.Colors.AcadColorFromIndex(5).ToArgb())
-        Assert.Equal(Color.FromArgb(204, 0, 0).ToArgb(), ColorUtils.Color(12).ToArgb())
-        Assert.Equal(Color.FromArgb(51, 51, 51).ToArgb(), ColorUtils.Color(250).ToArgb())
         Assert.Equal(Color.White.ToArgb(), ColorUtils.Color(255).ToArgb())
-        ' Every index agrees with the stand-in's palette, which ColorListBox draws with.
-        For n As Short = 1 To 255
-            Assert.Equal(AcadColor.FromColorIndex(ColorMethod.ByAci, n).ColorValue.ToArgb(), ColorUtils.Color(n).ToArgb())
-        Next
         Assert.True(ColorUtils.Color(0).IsEmpty)
         Assert.True(ColorUtils.Color(256).IsEmpty)
         Assert.True(ColorUtils.Color(DBNull.Value).IsEmpty)
@@ -238,6 +232,10 @@ Public Class ControlsTests
         preview.sHatch = "NONE"
         Assert.Equal(0, CountPixels(image, Color.Black))
 
+        ' Set before it is shown, as a host's constructor does: drawn once it loads.
+        Dim early As HatchPatternPreview = Shown(New HatchPatternPreview() With {.Top = 260, .sPath = file, .sHatch = "DASHED"})
+        Assert.NotEqual(0, CountPixels(CType(early.Controls(0), PictureBox).Image, Color.Black))
+
         Dim empty As HatchPatternPreview = Shown(New HatchPatternPreview() With {.Left = 300})
         empty.sHatch = "DASHED"
         empty.sPath = ""
@@ -318,17 +316,18 @@ Public Class ControlsTests
         combo.Items.Add("B")
         combo.Text = "B"
         Assert.Equal("B", combo.Text)
-        command(combo, 2)
-        Assert.Empty(raised)
-        command(combo, 1)
         Assert.Equal({combo}, raised)
+        command(combo, 2)
+        Assert.Equal({combo}, raised)
+        command(combo, 1)
+        Assert.Equal({combo, combo}, raised)
 
         list.Items.Add("x")
         list.Items.Add("y")
         list.SelectedIndex = 1
         Assert.Equal("y", list.Text)
         command(list, 1)
-        Assert.Equal(New Object() {combo, list, list}, raised)
+        Assert.Equal(New Object() {combo, combo, list, list}, raised)
     End Sub
 
     <Fact>

@@ -197,8 +197,15 @@ Public Class PelneNoTests
         AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "FULL"}, New Line(Point3d.Origin, New Point3d(1, 1, 0)))
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_USED"})
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_UNUSED"})
+        ' A polyline's doubled vertex counts for that polyline only.
+        Dim plOpen As New Polyline(), plCollapsed As New Polyline()
+        For Each pt As Point2d In {New Point2d(10, 10), New Point2d(10, 10), New Point2d(15, 10)}
+            plOpen.AddVertexAt(plOpen.NumberOfVertices, pt, 0, 0, 0)
+        Next
+        plCollapsed.AddVertexAt(0, New Point2d(10, 10), 0, 0, 0)
+        plCollapsed.AddVertexAt(1, New Point2d(10, 10), 0, 0, 0)
         Dim ids As ObjectId() = Draw(db, New Line(Point3d.Origin, New Point3d(4, 0, 0)) With {.LayerId = idUsed},
-                                     New Line(New Point3d(2, 2, 0), New Point3d(2, 2, 0)))
+                                     New Line(New Point3d(2, 2, 0), New Point3d(2, 2, 0)), plOpen, plCollapsed)
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             tr.GetObject(ids(0), OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "APP_USED"), New TypedValue(1000, "x"))
             tr.Commit()
@@ -217,8 +224,7 @@ Public Class PelneNoTests
         Assert.True(regApps.Has("APP_USED"))
 
         DrawingCleanup.ZeroLengthCurves()
-        Assert.False(ids(0).IsErased)
-        Assert.True(ids(1).IsErased)
+        Assert.Equal({False, True, False, True}, ids.Select(Function(id) id.IsErased))
     End Sub
 
     <Fact>
@@ -298,7 +304,12 @@ Public Class PelneNoTests
         Assert.Equal({"_REGEN"}, File.ReadAllLines(sLog))
         File.Delete(sLog)
 
-        Utils.SetEnvironmentVariable("CMDECHO", "1")
+        ' Echo is read from the host's system variable, turned off and restored.
+        Application.SetSystemVariable("CMDECHO", 0)
+        Utils.StagSendCommand("_ZOOM _E ", True, False)
+        Assert.Equal({"_ZOOM _E ", "(setvar ""CMDECHO"" 0) "}, doc.SentToExecute)
+        doc.SentToExecute.Clear()
+        Application.SetSystemVariable("CMDECHO", 1)
         Utils.StagSendCommand("_ZOOM _E ", True, False)
         Assert.Equal({"^C^C (setvar ""CMDECHO"" 0) ", "_ZOOM _E ", "(setvar ""CMDECHO"" 1) "}, doc.SentToExecute)
 
@@ -334,15 +345,15 @@ Public Class PelneNoTests
         Assert.True(Settings.SetCurrentProfileOptionsRegistryValue("General", "RenvaVoTest", sValue, Microsoft.Win32.RegistryValueKind.String))
         Assert.Equal(sValue, Settings.GetCurrentProfileOptionsRegistryValue("General", "RenvaVoTest"))
 
-        ' Without the factory data file Load keeps what is set.
-        Dim sFactory As String = Settings.MainPath & RenvaVo.Resources.sIniFile_Factory_Data
-        File.Move(sFactory, sFactory & ".away")
+        ' Without the factory data file Load keeps what is set: MainPath points at an empty folder.
+        Dim fldMainPath As Reflection.FieldInfo = GetType(Settings).GetField("sMainPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        fldMainPath.SetValue(Nothing, Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName & Path.DirectorySeparatorChar)
         Try
             Settings.LastSelectedFolder = "kept"
             Settings.Load()
             Assert.Equal("kept", Settings.LastSelectedFolder)
         Finally
-            File.Move(sFactory & ".away", sFactory)
+            fldMainPath.SetValue(Nothing, RenvaVo.Resources.sMainPath)
         End Try
     End Sub
 
@@ -353,8 +364,11 @@ Public Class PelneNoTests
         Assert.Equal("Color", ini.GetPath("General", "ColorBookPath"))
         Assert.Equal("none", ini.GetValue("General", "Missing", "none"))
         Dim sValue As String = Guid.NewGuid().ToString()
-        Assert.True(ini.SetValue("Test", "Run", sValue))
-        Assert.Equal(sValue, New INI().GetValue("Test", "Run"))
+        Dim sCopy As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".XML")
+        File.Copy(Settings.MainPath & "RenvaVo.XML", sCopy)
+        Assert.True(New INI(sCopy).SetValue("Test", "Run", sValue))
+        Assert.Equal(sValue, New INI(sCopy).GetValue("Test", "Run"))
+        File.Delete(sCopy)
         ' A file that is not there gives the default.
         Assert.Equal("none", New INI("/nonexistent/RenvaVo.XML").GetValue("General", "SupportFiles", "none"))
     End Sub

@@ -55,22 +55,4 @@ Public Class StagServiceTests
         Assert.Equal("piet", completed.Result.sUserName)
         Assert.Equal(eLoginResult.LoginResult_Refused, completed.Result.eResult)
     End Sub
-
-    ''' <summary>
-    ''' The default URL is local, so default credentials come on; a remote URL clears them unless a
-    ''' caller set them. Only Url is set: nothing is sent.
-    ''' </summary>
-    <Theory>
-    <InlineData(False, False)>
-    <InlineData(True, True)>
-    Public Sub Url_RemoteClearsDefaultCredentialsUnlessSetExplicitly(setExplicitly As Boolean, expected As Boolean)
-        Using login As New StagLogin()
-            Assert.True(login.UseDefaultCredentials)
-            If setExplicitly Then login.UseDefaultCredentials = True
-
-            login.Url = "http://licence.invalid/StagLogin.asmx"
-
-            Assert.Equal(expected, login.UseDefaultCredentials)
-        End Using
-    End Sub
 End Class

@@ -32,7 +32,7 @@ Module ControlsWindow
         typeList.Lines.Items.AddRange({"Lijn - 01", "Lijn - 02"})
         AddHandler typeList.SelectionChanged, Sub() Console.WriteLine("LineTypeListBox: " & Bibliotheek.sniplijst(typeList.Lines.SelectedIndex).Omschrijving)
 
-        Dim hatch As New HatchPatternPreview()
+        Dim hatch As New HatchPatternPreview() With {.sHatch = "BRICK", .sPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example.pat")}
 
         Dim folder As New OpenFolder() With {.Text = IO.Path.GetTempPath()}
         AddHandler folder.SelectedFolder, Sub(sFolder) Console.WriteLine("OpenFolder: " & sFolder)
@@ -57,17 +57,16 @@ Module ControlsWindow
 
         flow.Controls.AddRange({colorCombo, colorList, weightList, typeList, hatch, folder, scales, sizes, stagCombo, stagList})
 
-        ' The preview draws once it is loaded; a first pick in each list, so that its event is seen
-        ' at once.
+        ' A first pick in each list, so that its event is seen at once.
         AddHandler form.Shown, Sub()
-                                   hatch.sHatch = "BRICK"
-                                   hatch.sPath = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example.pat")
                                    colorCombo.SelectedIndex = 5
                                    colorList.Lines.SelectedIndex = 1
                                    weightList.Lines.SelectedIndex = 1
                                    typeList.Lines.SelectedIndex = 1
                                    scales.UnitScale = "1:50"
                                    sizes.aq = 2.5
+                                   stagCombo.Text = "B"
+                                   stagList.SelectedIndex = 1
                                End Sub
         If args.Length > 1 Then
             Dim timer As New Timer With {.Interval = CInt(args(1)) * 1000, .Enabled = True}

@@ -158,10 +158,9 @@ Public Class ExcelData
             Dim sheet As ExcelApp.Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
 
             Dim NumberOfColumns As Integer = sheet.UsedRange.Columns.Count
-            ' A positive nMaxrows caps the last row. nStartRow = 5 and nMaxrows = 10 give 14, so r
-            ' stops at 13 and sheet row 14 is the last one read. Zero or less reads the whole used
-            ' range. nStartRow is used only in this sum.
-            Dim NumberOfRows As Integer = If(nMaxrows > 0, nStartRow - 1 + nMaxrows, sheet.UsedRange.Rows.Count)
+            ' Sheet rows nStartRow to nStartRow + nMaxrows - 1 are read, never past the used range;
+            ' nMaxrows of zero or less reads to the end of the used range.
+            Dim NumberOfRows As Integer = If(nMaxrows > 0, Math.Min(nStartRow - 1 + nMaxrows, sheet.UsedRange.Rows.Count), sheet.UsedRange.Rows.Count)
             ' One table column for each sheet column; the first is IsCellImage.
             For c = 2 To NumberOfColumns : m_Data.Columns.Add() : Next
 
@@ -172,11 +171,10 @@ Public Class ExcelData
 
             mc1 = R1.Matches(sUsedRange) : mc2 = R2.Matches(sUsedRange)
             If mc1.Count > 0 Then nHeaderLines = Integer.Parse(mc1(0).Groups("row").Value)
-            ' Without the + 1 of the other overload, the two equal row numbers cancel to 0. The
-            ' loop then starts at sheet row 1, which the r > 0 check keeps out of the table.
-            If mc2.Count > 0 Then nHeaderLines = nHeaderLines - Integer.Parse(mc2(0).Groups("row").Value)
+            ' As in the other overload, sheet row 1 (the header) is never read.
+            If mc2.Count > 0 Then nHeaderLines = nHeaderLines - Integer.Parse(mc2(0).Groups("row").Value) + 1
 
-            For r = nHeaderLines To NumberOfRows - 1
+            For r = Math.Max(nHeaderLines, nStartRow - 1) To NumberOfRows - 1
 
                 obj = sheet.Rows(r + 1).Value
                 Dim currRow As DataRow = m_Data.NewRow()

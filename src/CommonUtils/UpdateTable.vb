@@ -114,6 +114,9 @@ Namespace CommonUtils
             ' Open the table, according to the passed SQL string
             ' This will allow flexibility so you can restrict the table significantly
             daAdapter = New OleDbDataAdapter(sSQL, cDatabase.Connection)
+            For loopCounter As Integer = 0 To sParameters.Length - 1
+                daAdapter.SelectCommand.Parameters.AddWithValue(sParameters(loopCounter), vValues(loopCounter))
+            Next
 
             ' To capture Insert rows, updates, etc, and produce update statements, we can
             ' use the CommandBuilder

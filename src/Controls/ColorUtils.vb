@@ -4,34 +4,10 @@ Imports Autodesk.AutoCAD.Colors
 Namespace Controls
 Public Class ColorUtils
 	''' <summary>
-	''' The AutoCAD Color Index palette as OLE colours (&amp;HBBGGRR), ACI n at index n - 1: 1 to 7 the
-	''' named colours, 8 and 9 greys, 10 to 249 twenty-four hues 15 degrees apart, each in five
-	''' brightnesses at full and at half saturation, 250 to 255 greys from dark to white.
+	''' The host's AutoCAD Color Index palette as OLE colours (&amp;HBBGGRR), ACI n at index n - 1.
 	''' </summary>
-	Public Shared ReadOnly acadColors() As Integer = MakeAcadColors()
-
-	Private Shared Function MakeAcadColors() As Integer()
-		Dim colors(254) As Integer
-		Dim named() As Integer = {&HFF, &HFFFF, &HFF00, &HFFFF00, &HFF0000, &HFF00FF, &HFFFFFF, &H808080, &HC0C0C0}
-		Dim brightness() As Double = {1, 0.8, 0.6, 0.5, 0.3}
-		Array.Copy(named, colors, named.Length)
-		For n As Integer = 10 To 249
-			Dim hue As Double = ((n - 10) \ 10) * 15
-			Dim shade As Double = 255 * brightness((n Mod 10) \ 2)
-			Dim saturation As Double = If(n Mod 2 = 0, 1, 0.5)
-			For channel As Integer = 0 To 2
-				' A channel (red at 0, green at 120, blue at 240 degrees) is full within 60 degrees
-				' of the hue and empty beyond 120.
-				Dim distance As Double = Math.Abs(((hue - channel * 120) Mod 360 + 540) Mod 360 - 180)
-				Dim share As Double = Math.Min(1, Math.Max(0, 2 - distance / 60))
-				colors(n - 1) += CInt(shade * (1 - saturation * (1 - share))) << (8 * channel)
-			Next
-		Next
-		For n As Integer = 250 To 255
-			colors(n - 1) = CInt(51 + (n - 250) * 40.8) * &H10101
-		Next
-		Return colors
-	End Function
+	Public Shared ReadOnly acadColors() As Integer = Enumerable.Range(1, 255).Select(Function(n) ColorTranslator.ToOle(
+		Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByAci, CShort(n)).ColorValue)).ToArray()
 
 #Region "Autodesk createColor function"
 	'===================================================================

@@ -40,10 +40,12 @@ Public Class HatchPatternPreview
 
     End Sub
     ''' <summary>
-    ''' The bitmap is made once here, at the picture box size at load.
+    ''' The bitmap is made once here, at the picture box size at load, and the pattern set before
+    ''' is drawn into it.
     ''' </summary>
     Private Sub HatchPatternPreview_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Pic.Image = New Bitmap(Pic.Width, Pic.Height)
+        ReDraw()
     End Sub
 
     Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T

@@ -52,6 +52,10 @@ Public Class StagCombo
         MyBase.WndProc(m)
     End Sub
 
+    Private Sub cbo_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstCombo.SelectedIndexChanged
+        RaiseEvent SelectedIndexChanged(Me)
+    End Sub
+
 #End Region
 
 End Class

@@ -1346,6 +1346,7 @@ Namespace PelneNo
 
                     ElseIf TypeOf pCurve Is acDbServ.Polyline Then
                         Dim pPoly As acDbServ.Polyline = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Polyline)
+                        toDeletePts.Clear()
 
                         For j As Integer = 0 To pPoly.NumberOfVertices - 1 ' Checking for Arc between vertexes
                             If pPoly.GetBulgeAt(j) = 0.0 Then

@@ -138,7 +138,7 @@ Namespace PelneNo
 
             Dim sgPreviousCmdEcho As String
 
-            sgPreviousCmdEcho = GetAcadStringvariable("CMDECHO")
+            sgPreviousCmdEcho = Autodesk.AutoCAD.ApplicationServices.Core.Application.GetSystemVariable("CMDECHO")
             ' ^C^C cancels any active command before echo is turned off.
             If (sgPreviousCmdEcho = "1" And bDisableCmdEcho) Then
                 Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.SendStringToExecute("^C^C (setvar ""CMDECHO"" 0) ", False, False, False)
