@@ -39,11 +39,10 @@ Namespace Microsoft.Office.Interop.Excel
             m_Book = oBook
         End Sub
 
-        ''' <summary>A sheet by its name or by its 1-based position.</summary>
+        ''' <summary>A sheet by its name.</summary>
         Default Public ReadOnly Property Item(ByVal Index As Object) As Worksheet
             Get
-                If TypeOf Index Is String Then Return New Worksheet(m_Book.Worksheet(CStr(Index)))
-                Return New Worksheet(m_Book.Worksheet(CInt(Index)))
+                Return New Worksheet(m_Book.Worksheet(CStr(Index)))
             End Get
         End Property
     End Class
@@ -124,20 +123,11 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>The n-th row, column or cell (row by row), counted from 1.</summary>
+        ''' <summary>The n-th row, counted from 1.</summary>
         Default Public ReadOnly Property Item(ByVal Index As Object) As Range
             Get
                 Dim n As Integer = CInt(Index) - 1
-                Select Case m_Unit
-                    Case Unit.Rows
-                        Return New Range(m_Sheet, m_nFirstRow + n, m_nFirstColumn, m_nFirstRow + n, m_nLastColumn, Unit.Cells)
-                    Case Unit.Columns
-                        Return New Range(m_Sheet, m_nFirstRow, m_nFirstColumn + n, m_nLastRow, m_nFirstColumn + n, Unit.Cells)
-                    Case Else
-                        Dim nColumns As Integer = m_nLastColumn - m_nFirstColumn + 1
-                        Dim nRow As Integer = m_nFirstRow + n \ nColumns, nColumn As Integer = m_nFirstColumn + n Mod nColumns
-                        Return New Range(m_Sheet, nRow, nColumn, nRow, nColumn, Unit.Cells)
-                End Select
+                Return New Range(m_Sheet, m_nFirstRow + n, m_nFirstColumn, m_nFirstRow + n, m_nLastColumn, Unit.Cells)
             End Get
         End Property
 

@@ -6,8 +6,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ' The system variables the library reads or sets, with the host's usual start values; the
         ' type of the start value is the type a variable keeps.
         Private Shared ReadOnly variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
-            {"ANGBASE", 0.0}, {"ANGDIR", CShort(0)}, {"AUNITS", CShort(0)}, {"AUPREC", CShort(0)},
-            {"CMDECHO", CShort(1)}, {"CPROFILE", "<<Unnamed Profile>>"}, {"DUPLICATE_RECORD_CLONING", CShort(1)},
+            {"ANGDIR", CShort(0)}, {"AUNITS", CShort(0)}, {"AUPREC", CShort(0)},
+            {"DUPLICATE_RECORD_CLONING", CShort(1)},
             {"REGENMODE", CShort(1)}}
 
         ''' <summary>The open drawings; DocumentManager.Add opens a blank one and makes it active.</summary>

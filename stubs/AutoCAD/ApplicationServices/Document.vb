@@ -5,12 +5,10 @@ Imports Autodesk.AutoCAD.EditorInput
 Namespace Autodesk.AutoCAD.ApplicationServices
     Public NotInheritable Class Document
         Friend Sub New(ByVal name As String)
-            Me.Name = name
             Database = New Database(True, True)
             Editor = New Editor(Me)
         End Sub
 
-        Public ReadOnly Property Name As String
         Public ReadOnly Property Database As Database
         Public ReadOnly Property Editor As Editor
 

@@ -1,23 +1,15 @@
 ' Stand-in for AutoCAD's .NET API: a colour given by its index (ACI) in the 256-colour palette.
 Namespace Autodesk.AutoCAD.Colors
     Public NotInheritable Class Color
-        Private ReadOnly method As ColorMethod
         Private ReadOnly index As Short
 
         Private Sub New(ByVal method As ColorMethod, ByVal index As Short)
-            Me.method = method
             Me.index = index
         End Sub
 
         Public Shared Function FromColorIndex(ByVal colorMethod As ColorMethod, ByVal colorIndex As Short) As Color
             Return New Color(colorMethod, colorIndex)
         End Function
-
-        Public ReadOnly Property ColorMethod As ColorMethod
-            Get
-                Return method
-            End Get
-        End Property
 
         Public ReadOnly Property ColorIndex As Short
             Get
@@ -61,10 +53,6 @@ Namespace Autodesk.AutoCAD.Colors
                               Return CInt(Math.Round(255 * value * (1 - saturation * Math.Max(0, Math.Min(Math.Min(k, 4 - k), 1)))))
                           End Function
             Return System.Drawing.Color.FromArgb(channel(5), channel(3), channel(1))
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return index.ToString(Globalization.CultureInfo.InvariantCulture)
         End Function
     End Class
 End Namespace

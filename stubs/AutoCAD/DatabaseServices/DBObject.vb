@@ -8,7 +8,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend handleValue As Long
         Friend erased As Boolean
         Friend isNew As Boolean
-        Friend openedDirectly As Boolean
         ''' <summary>-1 closed, else the OpenMode.</summary>
         Friend openState As Integer = -1
         ''' <summary>All xdata in order: for each application a 1001 name followed by its values.</summary>
@@ -30,13 +29,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property Id As ObjectId
             Get
                 Return ObjectId
-            End Get
-        End Property
-
-        Public ReadOnly Property OwnerId As ObjectId
-            Get
-                If owner Is Nothing Then Return ObjectId.Null
-                Return owner.ObjectId
             End Get
         End Property
 
@@ -146,12 +138,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return groups
         End Function
 
-        ''' <summary>Closes an object opened with ObjectId.Open; objects of a transaction close with it.</summary>
+        ''' <summary>Does nothing: objects of a transaction close with it.</summary>
         Public Sub Dispose() Implements IDisposable.Dispose
-            If openedDirectly Then
-                openedDirectly = False
-                openState = -1
-            End If
         End Sub
 
         Friend Sub AssertWriteEnabled()
@@ -200,23 +188,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return data
             End Get
         End Property
-
-        Public Overrides Function ToString() As String
-            Return "(" & code & "," & Convert.ToString(data) & ")"
-        End Function
     End Structure
 
     Public NotInheritable Class ResultBuffer
-        Implements IEnumerable(Of TypedValue), IDisposable
+        Implements IEnumerable(Of TypedValue)
 
         Private ReadOnly values As New List(Of TypedValue)
 
         Public Sub New(ByVal ParamArray values As TypedValue())
             Me.values.AddRange(values)
-        End Sub
-
-        Public Sub Add(ByVal value As TypedValue)
-            values.Add(value)
         End Sub
 
         Public Function AsArray() As TypedValue()
@@ -230,9 +210,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private Function GetEnumeratorUntyped() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
             Return GetEnumerator()
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-        End Sub
     End Class
 
     Public Class Xrecord
@@ -344,10 +321,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private ReadOnly members As New List(Of ObjectId)
 
-        Public Sub Append(ByVal id As ObjectId)
-            members.Add(id)
-        End Sub
-
         ''' <summary>The members that are neither erased nor gone.</summary>
         Public ReadOnly Property NumEntities As Integer
             Get
@@ -358,12 +331,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class Material
         Inherits DBObject
-        Public Property Name As String = ""
     End Class
 
     Public Class MLeaderStyle
         Inherits DBObject
-        Public Property Name As String = ""
     End Class
 
     Public Class MlineStyle
@@ -373,7 +344,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class TableStyle
         Inherits DBObject
-        Public Property Name As String = ""
     End Class
 
     Public Class PlotSettings

@@ -185,12 +185,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property MLeaderStyleDictionaryId As ObjectId
-            Get
-                Return DictionaryId("ACAD_MLEADERSTYLE")
-            End Get
-        End Property
-
         Public ReadOnly Property PlotSettingsDictionaryId As ObjectId
             Get
                 Return DictionaryId("ACAD_PLOTSETTINGS")

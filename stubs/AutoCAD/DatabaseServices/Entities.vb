@@ -58,11 +58,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             maxValue = New Point3d(Math.Max(maxValue.X, point.X), Math.Max(maxValue.Y, point.Y), Math.Max(maxValue.Z, point.Z))
         End Sub
 
-        Public Sub AddExtents(ByVal other As Extents3d)
-            AddPoint(other.MinPoint)
-            AddPoint(other.MaxPoint)
-        End Sub
-
         ''' <summary>The box around the points, Nothing for none.</summary>
         Friend Shared Function Enclosing(ByVal points As IEnumerable(Of Point3d)) As Extents3d?
             Dim result As Extents3d? = Nothing
@@ -214,8 +209,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private ReadOnly points As New List(Of Point2d)
         Private ReadOnly bulges As New List(Of Double)
 
-        Public Property Closed As Boolean
-
         Public Sub AddVertexAt(ByVal index As Integer, ByVal pt As Point2d, ByVal bulge As Double, ByVal startWidth As Double, ByVal endWidth As Double)
             points.Insert(index, pt)
             bulges.Insert(index, bulge)
@@ -226,10 +219,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return points.Count
             End Get
         End Property
-
-        Public Function GetPoint2dAt(ByVal index As Integer) As Point2d
-            Return points(index)
-        End Function
 
         Public Function GetPoint3dAt(ByVal index As Integer) As Point3d
             Return New Point3d(points(index).X, points(index).Y, 0)
@@ -247,14 +236,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Overrides ReadOnly Property EndPoint As Point3d
             Get
-                Return If(Closed, GetPoint3dAt(0), GetPoint3dAt(points.Count - 1))
+                Return GetPoint3dAt(points.Count - 1)
             End Get
         End Property
 
         Private ReadOnly Property SegmentCount As Integer
             Get
                 If points.Count < 2 Then Return 0
-                Return If(Closed, points.Count, points.Count - 1)
+                Return points.Count - 1
             End Get
         End Property
 
@@ -541,12 +530,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             ScaleFactors = New Scale3d(1)
         End Sub
 
-        Public ReadOnly Property Name As String
-            Get
-                Return DirectCast(BlockTableRecord.Item, BlockTableRecord).Name
-            End Get
-        End Property
-
         Public ReadOnly Property AttributeCollection As AttributeCollection
             Get
                 Return New AttributeCollection(Me)
@@ -596,12 +579,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If owner.Database Is Nothing Then Return ObjectId.Null
             Return owner.Database.AddObject(attributeToAdd, owner)
         End Function
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return owner.attributes.Where(Function(item) item.IsLive).Count()
-            End Get
-        End Property
 
         Public Function GetEnumerator() As IEnumerator(Of ObjectId) Implements IEnumerable(Of ObjectId).GetEnumerator
             Return owner.attributes.Where(Function(item) item.IsLive).Select(Function(item) item.ObjectId).ToList().GetEnumerator()

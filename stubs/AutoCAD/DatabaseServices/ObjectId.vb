@@ -103,14 +103,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return top.GetObject(Me, mode, openErased)
         End Function
 
-        ''' <summary>Opens the object outside any transaction; disposing it closes it again.</summary>
-        Public Function Open(ByVal mode As OpenMode, ByVal openErased As Boolean) As DBObject
-            target.CheckOpen(openErased)
-            target.openedDirectly = True
-            target.Raise(mode)
-            Return target
-        End Function
-
         Public Shared Operator =(ByVal a As ObjectId, ByVal b As ObjectId) As Boolean
             Return a.target Is b.target
         End Operator
@@ -136,12 +128,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Inherits System.Collections.ObjectModel.Collection(Of ObjectId)
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal ids As ObjectId())
-            For Each id As ObjectId In ids
-                Add(id)
-            Next
         End Sub
     End Class
 End Namespace

@@ -83,9 +83,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private ReadOnly entities As New List(Of Entity)
 
-        ''' <summary>The drawing a reference (xref) block points at; empty for an ordinary block.</summary>
-        Public Property PathName As String = ""
-
         Friend Function LiveEntities() As List(Of Entity)
             Return entities.Where(Function(item) item.IsLive).ToList()
         End Function
@@ -104,7 +101,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property IsExternalReference As Boolean
             Get
-                Return PathName <> ""
+                Return False
             End Get
         End Property
 

@@ -7,7 +7,6 @@ Namespace Autodesk.AutoCAD.EditorInput
     Public Enum PromptStatus
         OK
         Cancel
-        None
         [Error]
     End Enum
 

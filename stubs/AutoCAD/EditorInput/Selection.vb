@@ -9,12 +9,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             Me.ids = ids
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return ids.Length
-            End Get
-        End Property
-
         Public Function GetObjectIds() As ObjectId()
             Return CType(ids.Clone(), ObjectId())
         End Function

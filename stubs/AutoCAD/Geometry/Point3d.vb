@@ -40,10 +40,6 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Point3d(a.X + v.X, a.Y + v.Y, a.Z + v.Z)
         End Operator
 
-        Public Shared Operator -(ByVal a As Point3d, ByVal v As Vector3d) As Point3d
-            Return New Point3d(a.X - v.X, a.Y - v.Y, a.Z - v.Z)
-        End Operator
-
         Public Shared Operator =(ByVal a As Point3d, ByVal b As Point3d) As Boolean
             Return a.DistanceTo(b) <= EqualPoint
         End Operator
@@ -51,14 +47,6 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Shared Operator <>(ByVal a As Point3d, ByVal b As Point3d) As Boolean
             Return Not a = b
         End Operator
-
-        Public Overrides Function Equals(ByVal obj As Object) As Boolean
-            Return TypeOf obj Is Point3d AndAlso Me = DirectCast(obj, Point3d)
-        End Function
-
-        Public Overrides Function GetHashCode() As Integer
-            Return 0
-        End Function
 
         Public Overrides Function ToString() As String
             Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)

@@ -8,11 +8,9 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Sub New(ByVal x As Double, ByVal y As Double, ByVal z As Double)
             Me.X = x
             Me.Y = y
-            Me.Z = z
         End Sub
 
         Public ReadOnly Property X As Double
         Public ReadOnly Property Y As Double
-        Public ReadOnly Property Z As Double
     End Structure
 End Namespace

@@ -43,17 +43,5 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Shared Operator *(ByVal v As Vector3d, ByVal factor As Double) As Vector3d
             Return New Vector3d(v.X * factor, v.Y * factor, v.Z * factor)
         End Operator
-
-        Public Shared Operator +(ByVal a As Vector3d, ByVal b As Vector3d) As Vector3d
-            Return New Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z)
-        End Operator
-
-        Public Shared Operator -(ByVal a As Vector3d, ByVal b As Vector3d) As Vector3d
-            Return New Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z)
-        End Operator
-
-        Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)
-        End Function
     End Structure
 End Namespace

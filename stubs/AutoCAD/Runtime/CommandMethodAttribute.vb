@@ -5,9 +5,6 @@ Namespace Autodesk.AutoCAD.Runtime
         Inherits Attribute
 
         Public Sub New(ByVal globalName As String)
-            Me.GlobalName = globalName
         End Sub
-
-        Public ReadOnly Property GlobalName As String
     End Class
 End Namespace

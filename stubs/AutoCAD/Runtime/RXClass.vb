@@ -33,10 +33,6 @@ Namespace Autodesk.AutoCAD.Runtime
         Public Function IsDerivedFrom(ByVal other As RXClass) As Boolean
             Return other IsNot Nothing AndAlso other.type.IsAssignableFrom(type)
         End Function
-
-        Public Overrides Function ToString() As String
-            Return Name
-        End Function
     End Class
 
     Public Class RXObject

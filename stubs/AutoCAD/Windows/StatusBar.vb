@@ -1,7 +1,6 @@
 ' Stand-in for AutoCAD's .NET API: the application's status bar with its tray items.
 Namespace Autodesk.AutoCAD.Windows
     Public Enum IconType
-        None
         Information
     End Enum
 
