@@ -7,7 +7,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ' type of the start value is the type a variable keeps.
         Private Shared ReadOnly variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"ANGDIR", CShort(0)}, {"AUNITS", CShort(0)}, {"AUPREC", CShort(0)},
-            {"DUPLICATE_RECORD_CLONING", CShort(1)},
+            {"CMDECHO", CShort(1)}, {"DUPLICATE_RECORD_CLONING", CShort(1)},
             {"REGENMODE", CShort(1)}}
 
         ''' <summary>The open drawings; DocumentManager.Add opens a blank one and makes it active.</summary>
