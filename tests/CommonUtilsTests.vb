@@ -22,7 +22,7 @@ Public Class CommonUtilsTests
         tmr.Start()
     End Sub
 
-    Private Shared Function NewFolder() As String
+    Friend Shared Function NewFolder() As String
         Dim sPath As String = Path.Combine(Path.GetTempPath(), "cu" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(sPath)
         Return sPath

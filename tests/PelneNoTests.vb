@@ -347,7 +347,7 @@ Public Class PelneNoTests
 
         ' Without the factory data file Load keeps what is set: MainPath points at an empty folder.
         Dim fldMainPath As Reflection.FieldInfo = GetType(Settings).GetField("sMainPath", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
-        fldMainPath.SetValue(Nothing, Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName & Path.DirectorySeparatorChar)
+        fldMainPath.SetValue(Nothing, CommonUtilsTests.NewFolder() & Path.DirectorySeparatorChar)
         Try
             Settings.LastSelectedFolder = "kept"
             Settings.Load()
@@ -364,7 +364,7 @@ Public Class PelneNoTests
         Assert.Equal("Color", ini.GetPath("General", "ColorBookPath"))
         Assert.Equal("none", ini.GetValue("General", "Missing", "none"))
         Dim sValue As String = Guid.NewGuid().ToString()
-        Dim sCopy As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".XML")
+        Dim sCopy As String = Path.Combine(CommonUtilsTests.NewFolder(), "RenvaVo.XML")
         File.Copy(Settings.MainPath & "RenvaVo.XML", sCopy)
         Assert.True(New INI(sCopy).SetValue("Test", "Run", sValue))
         Assert.Equal(sValue, New INI(sCopy).GetValue("Test", "Run"))

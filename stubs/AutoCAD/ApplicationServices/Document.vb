@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD.EditorInput
 
 Namespace Autodesk.AutoCAD.ApplicationServices
     Public NotInheritable Class Document
-        Friend Sub New(ByVal name As String)
+        Friend Sub New()
             Database = New Database(True, True)
             Editor = New Editor(Me)
         End Sub

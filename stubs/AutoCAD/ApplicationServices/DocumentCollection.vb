@@ -9,7 +9,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         ''' <summary>Opens a new blank drawing and makes it the active one.</summary>
         Public Function Add(ByVal name As String) As Document
-            Dim document As New Document(name)
+            Dim document As New Document()
             MdiActiveDocument = document
             Return document
         End Function

@@ -3,12 +3,12 @@ Namespace Autodesk.AutoCAD.Colors
     Public NotInheritable Class Color
         Private ReadOnly index As Short
 
-        Private Sub New(ByVal method As ColorMethod, ByVal index As Short)
+        Private Sub New(ByVal index As Short)
             Me.index = index
         End Sub
 
         Public Shared Function FromColorIndex(ByVal colorMethod As ColorMethod, ByVal colorIndex As Short) As Color
-            Return New Color(colorMethod, colorIndex)
+            Return New Color(colorIndex)
         End Function
 
         Public ReadOnly Property ColorIndex As Short
