@@ -56,6 +56,7 @@ Public Class CommonUtilsTests
         Assert.Equal(New Date(2024, 3, 5), Conversion.StrToDate("20.3.5.24"))
         Assert.Equal(New Date(2024, 3, 5), Conversion.StrToDate("2024,3!5."))
         Assert.Equal(New Date(2000, 1, 1), Conversion.StrToDate("2024.13.5", New Date(2000, 1, 1)))
+        Assert.Equal(New Date(2000, 1, 1), Conversion.StrToDate("2024.2.30", New Date(2000, 1, 1)))
         Assert.Equal(New Date(2000, 1, 1), Conversion.StrToDate("2024.3", New Date(2000, 1, 1)))
         Assert.Equal(Nothing, Conversion.StrToDate(Nothing))
     End Sub

@@ -192,8 +192,12 @@ Public Class Conversion
                 nSm = Convert.ToInt32(sm)
                 nSd = Convert.ToInt32(sd)
 
-                ' A month outside 1 to 12 returns dtError instead of reaching the constructor.
+                ' A month outside 1 to 12, a year outside 1 to 9999 or a day outside that month
+                ' returns dtError instead of reaching the constructor.
                 If (nSm < 1) Or (nSm > 12) Then
+                    Return dtError
+                End If
+                If (nSy < 1) OrElse (nSy > 9999) OrElse (nSd < 1) OrElse (nSd > Date.DaysInMonth(nSy, nSm)) Then
                     Return dtError
                 End If
 
@@ -261,6 +265,7 @@ Public Class Conversion
 
         img.UnlockBits(imgBits)
         bmp.UnlockBits(bmpBits)
+        bmp.Dispose()
 
         Return img
     End Function

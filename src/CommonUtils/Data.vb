@@ -52,6 +52,7 @@ Namespace CommonUtils
 
             Catch ex As System.Exception
                 Trace.WriteLine("Data.GetSQLTableToListbox; " & ex.Message)
+                cDatabase?.Close()
                 Return 0
             End Try
 

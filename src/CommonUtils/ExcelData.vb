@@ -100,7 +100,7 @@ Public Class ExcelData
 
                         Select Case m_Data.Columns(c - 1).DataType.ToString
 
-                            Case Is = "System.Datetime"
+                            Case Is = "System.DateTime"
                                 objCSVRow(c - 1) = System.DBNull.Value
                             Case Is = "System.Int64"
                                 objCSVRow(c - 1) = Int64.Parse(objCSVRow(c - 1), oCulture)
@@ -195,7 +195,7 @@ Public Class ExcelData
 
                         Select Case m_Data.Columns(c - 1).DataType.ToString
 
-                            Case Is = "System.Datetime"
+                            Case Is = "System.DateTime"
                                 objCSVRow(c - 1) = System.DBNull.Value
                             Case Is = "System.Int64"
                                 objCSVRow(c - 1) = Int64.Parse(objCSVRow(c - 1), oCulture)

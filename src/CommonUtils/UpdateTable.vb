@@ -61,7 +61,7 @@ Namespace CommonUtils
             Dim sSQLStripped As String
             Dim loopCounter As Integer
 
-            If InStr(sSQL, "SELECT") = 0 Then
+            If InStr(1, sSQL, "SELECT", CompareMethod.Text) = 0 Then
                 ' A table name has been passed, so convert it into a 'SELECT * FROM'... instead
                 sSQLStripped = sSQL
                 sSQL = "SELECT * FROM [" + sSQL + "]"
@@ -69,8 +69,8 @@ Namespace CommonUtils
                 ' A full select command line has been passed, usually for optimisation.
                 ' Try to get the table name from it.
                 sSQLStripped = ""
-                If InStr(sSQL, "FROM") > 0 Then
-                    sSQLStripped = Replace(sSQL.Substring(InStr(sSQL, "FROM") + 4), "[", "")
+                If InStr(1, sSQL, "FROM", CompareMethod.Text) > 0 Then
+                    sSQLStripped = Replace(sSQL.Substring(InStr(1, sSQL, "FROM", CompareMethod.Text) + 4), "[", "")
                     sSQLStripped = Replace(sSQLStripped, "]", "")
                 End If
             End If
@@ -205,6 +205,9 @@ Namespace CommonUtils
         Public Shadows Sub Dispose()
 
             bDispose = True
+            dbfDatabase.Dispose()
+            daAdapter.Dispose()
+            MyBase.Dispose()
 
         End Sub
 

@@ -26,11 +26,17 @@ Public Class Utils
 
 	Public Shared Sub SetTreeState(ByVal trvTree As TreeView, ByRef arState As ArrayList)
 		Dim tnNode As TreeNode
+		' Nodes at every depth, as GetTreeState records them, parents before their children.
+		Dim lstNodes As New List(Of TreeNode)(trvTree.Nodes.Cast(Of TreeNode)())
+		Dim nNode As Integer = 0
+		Do While nNode < lstNodes.Count
+			lstNodes.AddRange(lstNodes(nNode).Nodes.Cast(Of TreeNode)())
+			nNode += 1
+		Loop
 
 		For Each nstr As String In arState
-			' Only top-level nodes are matched, by text, so every same-named top-level node
-			' expands.
-			For Each tnNode In trvTree.Nodes
+			' Nodes are matched by text, so every same-named node expands.
+			For Each tnNode In lstNodes
 				If tnNode.Text = nstr Then
 					tnNode.Expand()
 				End If
