@@ -193,10 +193,13 @@ Public Class ControlsTests
         Assert.Equal({16, 20, 18}, {MeasureRow(list.Lines, 0), MeasureRow(list.Lines, 1), MeasureRow(list.Lines, 2)})
         Dim row As Bitmap = DrawRow(list.Lines, 0, 120, 16)
         Assert.Equal(Color.Red.ToArgb(), row.GetPixel(50, 8).ToArgb())
-        Assert.Equal(Color.White.ToArgb(), row.GetPixel(100, 15).ToArgb())
-        ' The blank bitmap of a missing file, and rows past lijnen, leave the row as it was.
-        Assert.Equal(120 * 16, CountPixels(DrawRow(list.Lines, 1, 120, 16), Color.White))
+        ' Rows get the background of their DrawItem arguments, selected ones AliceBlue.
+        Dim back As Color = New DrawItemEventArgs(Nothing, Nothing, Rectangle.Empty, 0, DrawItemState.None).BackColor
+        Assert.Equal(back.ToArgb(), row.GetPixel(100, 15).ToArgb())
+        ' The blank bitmap of a missing file shows the background; rows past lijnen leave the row as it was.
+        Assert.Equal(120 * 16, CountPixels(DrawRow(list.Lines, 1, 120, 16), back))
         Assert.Equal(120 * 16, CountPixels(DrawRow(list.Lines, 2, 120, 16, DrawItemState.Selected), Color.White))
+        Assert.Equal(Color.AliceBlue.ToArgb(), DrawRow(list.Lines, 0, 120, 16, DrawItemState.Selected).GetPixel(100, 15).ToArgb())
 
         list.Lines.SelectedIndex = 1
         Assert.Equal(1, changes)
@@ -282,6 +285,7 @@ Public Class ControlsTests
         scales.UnitScale = "1:100"
         Assert.Equal({"scale", "1:100"}, {raised.Last(), combo(scales).SelectedItem})
 
+        Assert.Equal(0.0, sizes.aq)
         sizes.aq = 25
         Assert.Equal({combo(sizes), 25.0}, {raised.Last(), sizes.aq})
 
@@ -290,6 +294,9 @@ Public Class ControlsTests
         Assert.Same(combo(styles), raised.Last())
         Assert.Equal(6, raised.Count)
 
+        ' Set and read before anything is selected.
+        fonts.FontName = "Courier"
+        Assert.Equal({"Courier", ""}, {fonts.FontName, units.Unit})
         combo(fonts).Items.Add("Arial")
         combo(fonts).SelectedIndex = 1
         Assert.Equal("Arial", fonts.FontName)

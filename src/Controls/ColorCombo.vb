@@ -61,53 +61,49 @@ Public Class ColorCombo
             ' first two use white text so it stays readable on the dark fill.
             If e.Index = 0 Then
                 bc = Color.Black
-                Using myBrush As New SolidBrush(bc)
+                Using myBrush As New SolidBrush(bc), sf As New StringFormat()
                     e.Graphics.FillRectangle(myBrush, e.Bounds)
 
-                    Dim sf As New StringFormat()
                     sf.LineAlignment = StringAlignment.Center
                     sf.Alignment = StringAlignment.Near
 
-                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, New SolidBrush(Color.White), e.Bounds, sf)
+                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, Brushes.White, e.Bounds, sf)
                 End Using
 
 
             ElseIf e.Index = 8 Then
                 bc = Color.DarkGray
-                Using myBrush As New SolidBrush(bc)
+                Using myBrush As New SolidBrush(bc), sf As New StringFormat()
                     e.Graphics.FillRectangle(myBrush, e.Bounds)
 
-                    Dim sf As New StringFormat()
                     sf.LineAlignment = StringAlignment.Center
                     sf.Alignment = StringAlignment.Near
 
-                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, New SolidBrush(Color.White), e.Bounds, sf)
+                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, Brushes.White, e.Bounds, sf)
                 End Using
 
             ElseIf e.Index = Me.cboColor.Items.Count - 1 Then
                 bc = Color.LightGray
-                Using myBrush As New SolidBrush(bc)
+                Using myBrush As New SolidBrush(bc), sf As New StringFormat()
                     e.Graphics.FillRectangle(myBrush, e.Bounds)
 
-                    Dim sf As New StringFormat()
                     sf.LineAlignment = StringAlignment.Center
                     sf.Alignment = StringAlignment.Near
 
-                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, New SolidBrush(Color.Black), e.Bounds, sf)
+                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, Brushes.Black, e.Bounds, sf)
                 End Using
             Else
 
                 ' The list position is passed as the color index, so items must be added in index
                 ' order starting at 0.
                 bc = e.Graphics.GetNearestColor(RenvaVo.Colors.AcadColorFromIndex(e.Index))
-                Using myBrush As New SolidBrush(bc)
+                Using myBrush As New SolidBrush(bc), sf As New StringFormat()
                     e.Graphics.FillRectangle(myBrush, e.Bounds)
 
-                    Dim sf As New StringFormat()
                     sf.LineAlignment = StringAlignment.Center
                     sf.Alignment = StringAlignment.Near
 
-                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, New SolidBrush(Color.Black), e.Bounds, sf)
+                    e.Graphics.DrawString(Me.cboColor.Items(e.Index).ToString, e.Font, Brushes.Black, e.Bounds, sf)
                 End Using
 
             End If

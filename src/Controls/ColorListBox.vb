@@ -62,18 +62,21 @@ Public Class ColorListBox
             ' Index must fit in a Short for CShort, or an OverflowException is thrown.
             Dim cmEntryColour As Autodesk.AutoCAD.Colors.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, CShort(Line.Index))
 
-            e.Graphics.FillRectangle(New SolidBrush(cmEntryColour.ColorValue), e.Bounds)
+            Using brush As New SolidBrush(cmEntryColour.ColorValue)
+                e.Graphics.FillRectangle(brush, e.Bounds)
+            End Using
 
-            ' The blue border is drawn only when State equals exactly Selected, NoAccelerator and
-            ' NoFocusRect; any other combination, such as one that adds Focus, gets the white
-            ' border.
-            If Not (e.State = (DrawItemState.Selected Or DrawItemState.NoAccelerator Or DrawItemState.NoFocusRect)) Then
+            ' A selected row gets the blue border, whatever other state flags (such as Focus) it
+            ' has; the others get the white border.
+            If (e.State And DrawItemState.Selected) = 0 Then
 
-                e.Graphics.DrawRectangle(New Pen(Brushes.White), e.Bounds)
+                e.Graphics.DrawRectangle(Pens.White, e.Bounds)
 
             Else
 
-                e.Graphics.DrawRectangle(New Pen(Brushes.Blue, 2.5), e.Bounds)
+                Using pen As New Pen(Brushes.Blue, 2.5)
+                    e.Graphics.DrawRectangle(pen, e.Bounds)
+                End Using
 
             End If
         End If
@@ -97,7 +100,6 @@ Public Class ColorListBox
         ' selection.
         If I > -1 Then I -= 1
         lstColor.SelectedIndex = I
-        RaiseEvent SelectionChanged(Me, System.EventArgs.Empty)
     End Sub
 
 End Class

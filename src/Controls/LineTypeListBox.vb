@@ -37,9 +37,9 @@ Namespace Controls
                     Exit Sub
                 End If
 
+                .DrawBackground()
                 If .State And DrawItemState.Selected Then
-                    .Graphics.FillRectangle(New SolidBrush(Color.AliceBlue), .Bounds)
-                    .DrawBackground()
+                    .Graphics.FillRectangle(Brushes.AliceBlue, .Bounds)
                 End If
                 ' The preview is drawn at its native size from the row's top-left corner, without
                 ' scaling.

@@ -75,14 +75,14 @@ Public Class LineWeightListBox
         Using p = New Pen(e.ForeColor, 1 + Math.Sqrt(LWWeightToValue(nWeight)))
 
             If (nSelected) Then
-                p.Brush = New SolidBrush(SystemColors.HighlightText)
+                p.Brush = SystemBrushes.HighlightText
                 e.Graphics.DrawLine(p, e.Bounds.X + 5, e.Bounds.Y + 3, e.Bounds.Width - 10, e.Bounds.Y + 3)
                 e.Graphics.DrawString(CType(Me.lstWeight.Items(e.Index), LineWeightMember).Text, e.Font,
-                                      New SolidBrush(SystemColors.HighlightText), e.Bounds.X + 5, e.Bounds.Y + 6)
+                                      SystemBrushes.HighlightText, e.Bounds.X + 5, e.Bounds.Y + 6)
             Else
                 e.Graphics.DrawLine(p, e.Bounds.X + 5, e.Bounds.Y + 3, e.Bounds.Width - 10, e.Bounds.Y + 3)
                 e.Graphics.DrawString(CType(Me.lstWeight.Items(e.Index), LineWeightMember).Text, e.Font,
-                                      New SolidBrush(SystemColors.ControlText), e.Bounds.X + 5,
+                                      SystemBrushes.ControlText, e.Bounds.X + 5,
                                       e.Bounds.Y + 6)
             End If
         End Using

@@ -29,6 +29,7 @@ Public Class OpenFolder
             txtFolder.Text = foldDialog.SelectedPath
             RaiseEvent SelectedFolder(foldDialog.SelectedPath)
         End If
+        foldDialog.Dispose()
     End Sub
 
     ''' <summary>

@@ -8,11 +8,17 @@ Public Class TextFont
     ' set displayed FontName 
     Public Property FontName() As String
         Get
+            If lstFonts.SelectedIndex = -1 Then Return lstFonts.Text
             Return lstFonts.Items(lstFonts.SelectedIndex)
         End Get
         Set(ByVal FontName As String)
-            ' Renames the selected entry in place instead of selecting another entry.
-            lstFonts.Items(lstFonts.SelectedIndex) = FontName
+            ' Renames the selected entry in place instead of selecting another entry; with none
+            ' selected, the name is shown in the box.
+            If lstFonts.SelectedIndex = -1 Then
+                lstFonts.Text = FontName
+            Else
+                lstFonts.Items(lstFonts.SelectedIndex) = FontName
+            End If
         End Set
     End Property
 

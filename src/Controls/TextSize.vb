@@ -16,6 +16,7 @@ Public Class TextSize
     ' set TextSize as value
     Public Property aq() As Double
         Get
+            If lstTextSize.SelectedIndex = -1 Then Return 0
             Return lstTextSize.Items(lstTextSize.SelectedIndex)
         End Get
         Set(TextSize As Double)

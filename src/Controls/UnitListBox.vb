@@ -9,8 +9,7 @@ Public Class UnitListBox
 
     Public Property Unit As String
         Get
-            ' Requires a selected item; with none selected, SelectedItem is Nothing and reading
-            ' Unit throws.
+            If lstUnit.SelectedItem Is Nothing Then Return ""
             Return lstUnit.SelectedItem.ToString
         End Get
         Set(value As String)
