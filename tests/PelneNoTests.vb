@@ -92,7 +92,8 @@ Public Class PelneNoTests
         Assert.False(Functions.Kwadrant1_4(Point3d.Origin, New Point3d(-2, 5, 0)))
         ' (0,50) seen from (50,0) lies at -45 degrees, added to the 90 given.
         Assert.Equal(Math.PI / 4, Functions.Ucsrotation(Math.PI / 2), 9)
-        doc.Editor.CurrentUserCoordinateSystem = Matrix3d.Rotation(Math.PI / 2, Vector3d.ZAxis, Point3d.Origin)
+        ' A UCS rotated 90 degrees, its origin moved to (100,0).
+        doc.Editor.CurrentUserCoordinateSystem = Matrix3d.Displacement(New Vector3d(100, 0, 0)) * Matrix3d.Rotation(Math.PI / 2, Vector3d.ZAxis, Point3d.Origin)
         Assert.Equal(-Math.PI / 2, Functions.AngleFromWcstoUcs(0), 9)
     End Sub
 
@@ -113,8 +114,10 @@ Public Class PelneNoTests
         Assert.True(ok)
         ' The first polyline segment, reversed, points down.
         Assert.Equal(-Math.PI / 2, Functions.CalculateAngleFromObject(Pick(doc, (ids(1), New Point3d(0, 1, 0))), Functions.CoordinateSystem.WCS, True, ok), 9)
+        ' In a UCS rotated 90 degrees the vertical line lies along the UCS X axis; its WCS angle stays.
         doc.Editor.CurrentUserCoordinateSystem = Matrix3d.Rotation(Math.PI / 2, Vector3d.ZAxis, Point3d.Origin)
-        Assert.Equal(Math.PI, Functions.CalculateAngleFromObject(Pick(doc, ids(0)), Functions.CoordinateSystem.UCS, False, ok), 9)
+        Assert.Equal(0, Functions.CalculateAngleFromObject(Pick(doc, ids(0)), Functions.CoordinateSystem.UCS, False, ok), 9)
+        Assert.Equal(Math.PI / 2, Functions.CalculateAngleFromObject(Pick(doc, ids(0)), Functions.CoordinateSystem.WCS, False, ok), 9)
         Assert.Equal(0, Functions.CalculateAngleFromObject(Pick(doc, ids(4)), Functions.CoordinateSystem.WCS, False, ok))
         Assert.False(ok)
         ' A cancelled pick.
@@ -268,11 +271,10 @@ Public Class PelneNoTests
         Assert.Equal("1.5,5 5x4", view())
         Zoom.ZoomToBoundary(New Point3d(1, 1, 0), New Point3d(3, 5, 0))
         Assert.Equal("2,3 2x4", view())
-        ' These two overloads zoom from the origin.
         Zoom.ZoomToBoundary(New Point2d(5, 5), New Point2d(6, 8))
-        Assert.Equal("3,4 6x8", view())
+        Assert.Equal("5.5,6.5 1x3", view())
         Zoom.ZoomToBoundary(New Point3d(5, 5, 0), New Point2d(8, 6))
-        Assert.Equal("4,3 8x6", view())
+        Assert.Equal("6.5,5.5 3x1", view())
     End Sub
 
     <Fact>
@@ -375,7 +377,7 @@ Public Class PelneNoTests
 
     <Fact>
     Public Sub J30_HiddenMessage()
-        UseHiddenMessagesFile()
+        Dim sFile As String = UseHiddenMessagesFile()
         Dim msg As New HiddenMessage("insert")
         Assert.Equal("Insert block", msg.Title)
         Assert.Equal(0, msg.Result)
@@ -384,6 +386,8 @@ Public Class PelneNoTests
         msg.Save()
         Dim reread As New HiddenMessage("insert")
         Assert.Equal(-1, reread.Result)
+        ' Save writes the list to its file.
+        Assert.Equal("T", Xml.Linq.XElement.Load(sFile).Elements.Single(Function(el) el.Attribute("id").Value = "insert").Attribute("result").Value)
         Assert.Equal(-1, New HiddenMessage("purge").Result)
     End Sub
 
@@ -392,6 +396,8 @@ Public Class PelneNoTests
         TrayWindow.Show()
         Assert.Equal("STAGbuilder: STAGbuilder update check is running in the background",
                      Autodesk.AutoCAD.Windows.TrayItemBubbleWindow.ShownLog.Last())
+        ' The tray item stays while its bubble is shown, and goes when the user closes it.
+        DirectCast(Assert.Single(Application.StatusBar.TrayItems), Autodesk.AutoCAD.Windows.TrayItemBubbleWindow).Close()
         Assert.Empty(Application.StatusBar.TrayItems)
     End Sub
 
@@ -465,17 +471,22 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub HiddenMessage_UnknownIdRaises()
+    Public Sub HiddenMessage_UnknownIdStartsANewEntry()
         UseHiddenMessagesFile()
-        Dim ex As Exception = Assert.ThrowsAny(Of Exception)(Function() New HiddenMessage("never-saved"))
-        Assert.Equal("This has not been previously set.", ex.Message)
+        Dim msg As New HiddenMessage("first-run") With {.Title = "First run", .Choice = -1}
+        Assert.Equal(0, msg.Result)
+        msg.Save()
+        Dim reread As New HiddenMessage("first-run")
+        Assert.Equal("First run", reread.Title)
+        Assert.Equal(-1, reread.Choice)
     End Sub
 #End Region
 
-    ''' <summary>Puts the test list where HiddenMessage reads it, before its type is first used.</summary>
-    Private Shared Sub UseHiddenMessagesFile()
+    ''' <summary>Puts the test list where HiddenMessage reads it, before its type is first used, and returns its path.</summary>
+    Private Shared Function UseHiddenMessagesFile() As String
         Dim sDirectory As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "RenvaVo")
         Directory.CreateDirectory(sDirectory)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "HiddenMessages.XML"), Path.Combine(sDirectory, "HiddenMessages.XML"), True)
-    End Sub
+        Return Path.Combine(sDirectory, "HiddenMessages.XML")
+    End Function
 End Class

@@ -48,11 +48,9 @@ Public Class Blocks
                                        ByVal idLayer As ObjectId) As ObjectId
         Dim idBTR As New ObjectId
 
-        Currentdocument.LockDocument()
-
         Dim db As Database = HostApplicationServices.WorkingDatabase
         Dim ed As Editor = Currentdocument.Editor
-        Using acTrans As Transaction = db.TransactionManager.StartTransaction()
+        Using docLock As DocumentLock = Currentdocument.LockDocument(), acTrans As Transaction = db.TransactionManager.StartTransaction()
             Dim bkTable As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
 
             ' Checked first because indexing the table with an unknown name throws.
@@ -82,16 +80,17 @@ Public Class Blocks
                 br.LayerId = idLayer
             End If
 
+            modelspace.AppendEntity(br)
+
+            acTrans.AddNewlyCreatedDBObject(br, True)
+
+            ' The attributes follow br into the database, so br must be in it first.
             'Do we have a block attribute definition
             If (btrX.HasAttributeDefinitions = True) Then
                 'br = blockreference
                 'acTrans = transaction
                 AddBlockAttribute(br, btrX, acTrans)
             End If
-
-            modelspace.AppendEntity(br)
-
-            acTrans.AddNewlyCreatedDBObject(br, True)
 
 
             ' Filling happens only after br is appended and added to the transaction, because the
@@ -135,9 +134,7 @@ Public Class Blocks
 
         Dim sVar As String = AcadApp.GetSystemVariable("ANGDIR")
 
-        Currentdocument.LockDocument()
-
-        Using acTrans As Transaction = db.TransactionManager.StartTransaction()
+        Using docLock As DocumentLock = Currentdocument.LockDocument(), acTrans As Transaction = db.TransactionManager.StartTransaction()
             Dim bkTable As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
 
             ' Check to see the block exists.

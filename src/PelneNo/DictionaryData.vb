@@ -68,9 +68,10 @@ Public Class DictionaryData
             'that they can cope with multiple sets of objects with different versions
             If acDict.Contains(_dictName) Then
                 ' Every sub-entry is removed before the command's dictionary itself, so no stale
-                ' keys survive into the rebuilt set.
+                ' keys survive into the rebuilt set. The entries are listed first, because removing
+                ' while the dictionary is enumerated can skip entries.
                 Using acDict2 As DBDictionary = acDict.GetAt(_dictName).GetObject(OpenMode.ForWrite)
-                    For Each entry As DBDictionaryEntry In acDict2
+                    For Each entry As DBDictionaryEntry In acDict2.Cast(Of DBDictionaryEntry)().ToList()
                         acDict2.Remove(entry.Value)
                     Next
                 End Using

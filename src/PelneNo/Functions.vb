@@ -91,12 +91,12 @@ Public Class Functions
         Dim acDoc As Document = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument
         Dim ed As Editor = acDoc.Editor
 
-        ' The first AngleFromXAxis term is always 0. The second is the angle, from the WCS origin,
-        ' of point (50,0,0) after the UCS matrix has moved it. Example: a UCS rotated 90° about
-        ' the WCS origin maps that point to (0,50,0), so a WCS angle of 0 becomes -π/2.
+        ' The first AngleFromXAxis term is always 0. The second is the angle, from the UCS origin,
+        ' of point (50,0,0), both moved by the UCS matrix. Example: a UCS rotated 90° about the
+        ' WCS origin maps that point to (0,50,0), so a WCS angle of 0 becomes -π/2.
         AngleFromWcstoUcs = dAngle + AngleFromXAxis(New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0), _
                                                     New Autodesk.AutoCAD.Geometry.Point3d(50, 0, 0)) - _
-                                                    AngleFromXAxis(New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0), _
+                                                    AngleFromXAxis(New Autodesk.AutoCAD.Geometry.Point3d(0, 0, 0).TransformBy(ed.CurrentUserCoordinateSystem), _
                                                     New Autodesk.AutoCAD.Geometry.Point3d(50, 0, 0).TransformBy(ed.CurrentUserCoordinateSystem))
     End Function
 
@@ -229,11 +229,12 @@ Public Class Functions
                 Dim tideal As Autodesk.AutoCAD.Geometry.Matrix3d
                 Select Case CoordinateSystem
                     Case Functions.CoordinateSystem.WCS
-                        ' The WCS option applies the inverse UCS matrix and the UCS option applies
-                        ' the matrix itself. Transforming a vector ignores the matrix translation.
-                        tideal = ed.CurrentUserCoordinateSystem.Inverse
+                        ' The entity's geometry is in WCS already, so the WCS option keeps it and
+                        ' the UCS option applies the inverse UCS matrix (WCS to UCS). Transforming
+                        ' a vector ignores the matrix translation.
+                        tideal = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
                     Case Functions.CoordinateSystem.UCS
-                        tideal = ed.CurrentUserCoordinateSystem
+                        tideal = ed.CurrentUserCoordinateSystem.Inverse
                     Case Else
                         tideal = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
 

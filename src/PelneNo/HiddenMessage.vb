@@ -12,9 +12,9 @@ Namespace PelneNo
 Public Class HiddenMessage
 
     Private m_sID As String
-    Private m_sTitle As String
-    Private m_sCategory As String
-    Private m_sApplication As String
+    Private m_sTitle As String = ""
+    Private m_sCategory As String = ""
+    Private m_sApplication As String = ""
     Private m_iResult As Integer
     Private m_iChoice As Integer
 
@@ -80,9 +80,9 @@ Public Class HiddenMessage
     '---------------------------
     Public Sub New(ByVal sID As String)
 
-        ' Raises when the id is not already in the list, so only ids that were saved before can be
-        ' constructed.
-        Load(sID)
+        ' An id not yet in the list starts a new entry, which Save adds to the list.
+        m_sID = sID
+        If m_elHiddenMessages.Elements.Any(Function(el) el.@id = sID) Then Load(sID)
     End Sub
 
 #End Region
@@ -95,9 +95,10 @@ Public Class HiddenMessage
 
     ''' <summary>
     ''' Set once by the shared constructor, from the file or as an empty HiddenDialogs root. Save
-    ''' changes only this in-memory element.
+    ''' changes this element and writes it to m_sFullPath.
     ''' </summary>
     Private Shared m_elHiddenMessages As XElement
+    Private Shared m_sFullPath As String
 
     '---------------------------
     Public Sub Load(ByVal sID As String)
@@ -182,6 +183,7 @@ ErrorHandler:
             elNewHiddenDialog.Add(New XAttribute("choice", If(m_iChoice <> 0, "T", "F")))
             m_elHiddenMessages.Add(elNewHiddenDialog)
         End If
+        m_elHiddenMessages.Save(m_sFullPath)
 
         Exit Sub
 
@@ -206,6 +208,7 @@ ErrorHandler:
         sDirectory = sDirectory + sConfigFile
 
         sFullPath = System.IO.Path.Combine(sDirectory, "HiddenMessages.XML")
+        m_sFullPath = sFullPath
 
         If Not System.IO.File.Exists(sFullPath) Then
             sFullPath = "C:\ProgramData\RenvaVo\HiddenMessages.XML"
@@ -213,13 +216,14 @@ ErrorHandler:
 
 
         ' With no file in either place, the folder is created and the list starts empty, but no
-        ' file is written here.
+        ' file is written here; Save writes it in that folder.
         If Not System.IO.File.Exists(sFullPath) Then
             System.IO.Directory.CreateDirectory(sDirectory)
             SaveMsg()
 
         Else
             m_elHiddenMessages = XElement.Load(sFullPath)
+            m_sFullPath = sFullPath
         End If
 
     End Sub

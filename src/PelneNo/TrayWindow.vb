@@ -22,9 +22,7 @@ Namespace PelneNo
                 Autodesk.AutoCAD.ApplicationServices.Application.StatusBar.TrayItems.Add(tb)
                 tb.ShowClosed()
             Catch ex As System.Exception
-            Finally
-                ' Runs on every path, so the bubble's tray item never remains in the status bar
-                ' after Show returns.
+                ' On a failure the tray item goes at once; else it stays until its bubble closes.
                 Autodesk.AutoCAD.ApplicationServices.Application.StatusBar.TrayItems.Remove(tb)
             End Try
         End Sub
@@ -32,8 +30,9 @@ Namespace PelneNo
         Private Shared Function CreateBubbleWindow() As TrayItemBubbleWindow
             Dim item As TrayItemBubbleWindow = New TrayItemBubbleWindow()
 
-            ' Every bubble made here gets this handler before it is added to the tray.
+            ' Every bubble made here gets these handlers before it is added to the tray.
             AddHandler item.MouseDown, AddressOf item_MouseDown
+            AddHandler item.Closed, Sub() Autodesk.AutoCAD.ApplicationServices.Application.StatusBar.TrayItems.Remove(item)
             Return item
         End Function
 

@@ -137,6 +137,7 @@ Public Class XLayerData
         ' Drops the last two characters. Math.Max keeps the length at zero for shorter text, e.g.
         ' "Wall-A" gives "Wall", and "A" or "" gives "".
         sLayerDescription = Left(oLayer.Description, Math.Max(0, Len(oLayer.Description) - 2))
+        LayerDesc = sLayerDescription
         Dim sLayerTypeDescription As String
         ' Last character only, e.g. "Wall-A" gives "A". An empty description gives "".
         sLayerTypeDescription = Right(oLayer.Description, 1)

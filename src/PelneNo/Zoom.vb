@@ -22,7 +22,8 @@ Public Class Zoom
         ''Get the currently active Document object
         Dim pDoc As Document = Core.Application.DocumentManager.MdiActiveDocument
 
-        Using pDB As Database = pDoc.Database
+        ' The active document's own database: it is not disposed here.
+        Dim pDB As Database = pDoc.Database
 
             Using oTrans As Transaction = pDB.TransactionManager.StartTransaction
                 Dim oBlkTbl As BlockTable = oTrans.GetObject(pDB.BlockTableId, OpenMode.ForRead)
@@ -40,8 +41,6 @@ Public Class Zoom
                 oTrans.Commit()
             End Using    ''Transaction
 
-        End Using   ''Database
-
     End Sub   ''ModelZoomExtents
 
 
@@ -57,35 +56,34 @@ Public Class Zoom
     ''
     Public Shared Sub ZoomToBoundary(ByVal pLowerleft As Point2d, ByVal pUpperRight As Point2d)
 
-        ''Create a new point (0, 0, 0) for the lower-left corner
-        Dim pBoundaryLowerLeft As Point3d = New Point3d(0, 0, 0)
+        ''Create a new point (pLowerleft.X, pLowerleft.Y, 0) for the lower-left corner
+        Dim pBoundaryLowerLeft As Point3d = New Point3d(pLowerleft.X, pLowerleft.Y, 0)
 
         ''Create a new point (pUpperRight.X, pUpperRight.Y, 0) for the upper-right corner
         Dim pBoundaryUpperRight As Point3d = New Point3d(pUpperRight.X, pUpperRight.Y, 0)
 
         ''Change the view by the new boundary
-        ZoomToWindow(New Point3d(0, 0, 0), New Point3d(pUpperRight.X, pUpperRight.Y, 0))
+        ZoomToWindow(pBoundaryLowerLeft, pBoundaryUpperRight)
 
     End Sub   ''ZoomToBoundary
 
 
     Public Shared Sub ZoomToBoundary(ByVal pLowerleft As Point3d, ByVal pUpperRight As Point2d)
 
-        ''Create a new point (0, 0, 0) for the lower-left corner
-        Dim pBoundaryLowerLeft As Point3d = New Point3d(0, 0, 0)
+        ''Create a new point (pLowerleft.X, pLowerleft.Y, 0) for the lower-left corner
+        Dim pBoundaryLowerLeft As Point3d = New Point3d(pLowerleft.X, pLowerleft.Y, 0)
 
         ''Create a new point (pUpperRight.X, pUpperRight.Y, 0) for the upper-right corner
         Dim pBoundaryUpperRight As Point3d = New Point3d(pUpperRight.X, pUpperRight.Y, 0)
 
         ''Change the view by the new boundary
-        ZoomToWindow(New Point3d(0, 0, 0), New Point3d(pUpperRight.X, pUpperRight.Y, 0))
+        ZoomToWindow(pBoundaryLowerLeft, pBoundaryUpperRight)
 
     End Sub   ''ZoomToBoundary
 
 
     ''' <summary>
-    ''' This overload keeps the Z of both corners, while the other overloads drop the lower-left
-    ''' point's coordinates and use zero for Z.
+    ''' This overload keeps the Z of both corners, while the other overloads use zero for Z.
     ''' </summary>
     Public Shared Sub ZoomToBoundary(pLowerleft As Point3d, pUpperRight As Point3d)
 

@@ -74,9 +74,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return GetObject(id, mode, openErased)
         End Function
 
-        ''' <summary>Objects join the database when appended or set; this only hands a resident one to the transaction.</summary>
+        ''' <summary>Objects join the database when appended or set; this only hands a resident one to the transaction, and refuses one that is not.</summary>
         Public Sub AddNewlyCreatedDBObject(ByVal obj As DBObject, ByVal add As Boolean)
-            If add AndAlso obj.Database IsNot Nothing Then Added(obj)
+            If add AndAlso obj.Database Is Nothing Then Throw New InvalidOperationException("eNotInDatabase")
+            If add Then Added(obj)
         End Sub
 
         Friend Sub Added(ByVal item As DBObject)

@@ -23,6 +23,7 @@ Namespace Autodesk.AutoCAD.Windows
         Public Shared ReadOnly Property ShownLog As New List(Of String)
 
         Public Event MouseDown As EventHandler
+        Public Event Closed As EventHandler
 
         Public Property IconType As IconType
         Public Property TipDepth As Integer
@@ -31,6 +32,11 @@ Namespace Autodesk.AutoCAD.Windows
 
         Public Sub ShowClosed()
             ShownLog.Add(Title & ": " & TipText)
+        End Sub
+
+        ''' <summary>The user closes the bubble.</summary>
+        Public Sub Close()
+            RaiseEvent Closed(Me, EventArgs.Empty)
         End Sub
     End Class
 End Namespace
