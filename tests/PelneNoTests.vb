@@ -209,8 +209,11 @@ Public Class PelneNoTests
         plCollapsed.AddVertexAt(1, New Point2d(10, 10), 0, 0, 0)
         Dim ids As ObjectId() = Draw(db, New Line(Point3d.Origin, New Point3d(4, 0, 0)) With {.LayerId = idUsed},
                                      New Line(New Point3d(2, 2, 0), New Point3d(2, 2, 0)), plOpen, plCollapsed)
+        ' A viewport's xdata keeps its own application (here ACAD) only.
+        Dim idViewport As ObjectId = Draw(db, New Viewport())(0)
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             tr.GetObject(ids(0), OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "APP_USED"), New TypedValue(1000, "x"))
+            tr.GetObject(idViewport, OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "ACAD"), New TypedValue(1000, "x"))
             tr.Commit()
         End Using
 
@@ -224,7 +227,7 @@ Public Class PelneNoTests
         DrawingCleanup.Purge(DrawingCleanup.PurgeItem.ApplicationName, 2, db)
         Dim regApps As RegAppTable = Open(Of RegAppTable)(db.RegAppTableId)
         Assert.False(regApps.Has("APP_UNUSED"))
-        Assert.True(regApps.Has("APP_USED"))
+        Assert.True(regApps.Has("APP_USED") AndAlso regApps.Has("ACAD"))
 
         DrawingCleanup.ZeroLengthCurves()
         Assert.Equal({False, True, False, True}, ids.Select(Function(id) id.IsErased))
@@ -429,11 +432,14 @@ Public Class PelneNoTests
         AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "L1"})
         AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "B1"})
         AddRecord(db.LinetypeTableId, New LinetypeTableRecord With {.Name = "DASHED"})
+        AddRecord(db.DimStyleTableId, New DimStyleTableRecord With {.Name = "DIM2"})
         DrawingCleanup.Purge(DrawingCleanup.PurgeItem.All And Not DrawingCleanup.PurgeItem.Layers, 0, db)
         Assert.True(Open(Of BlockTable)(db.BlockTableId).Has("B1"))
         Assert.Throws(Of ArgumentException)(Sub() DrawingCleanup.Purge("Layer"))
-        ' Names are read without regard to case; linetypes other than ByLayer, ByBlock and Continuous go.
-        DrawingCleanup.Purge("layers, LINETYPES", db)
+        ' Names are read without regard to case; linetypes other than ByLayer, ByBlock and Continuous go,
+        ' and dimension styles other than the current one.
+        DrawingCleanup.Purge("layers, LINETYPES, dimstyles", db)
+        Assert.Equal({False, True}, {"DIM2", "Standard"}.Select(Function(name) Open(Of DimStyleTable)(db.DimStyleTableId).Has(name)))
         Assert.Equal({"0"}, LayerNames(db))
         Assert.Equal({"ByBlock", "ByLayer", "Continuous"}, Open(Of LinetypeTable)(db.LinetypeTableId).Cast(Of ObjectId)() _
                      .Select(Function(id) Open(Of LinetypeTableRecord)(id).Name).OrderBy(Function(s) s, StringComparer.Ordinal))

@@ -248,9 +248,13 @@ Namespace PelneNo
                                     End If
 
                                     If tv.Value.ToString() = regAppRecord.Name Then
-                                        Continue For
+                                        regAppUsed = True
+                                        Exit For
                                     End If
                                 Next
+                                If Not regAppUsed Then
+                                    Continue For
+                                End If
                             Else
                                 ' GetXDataForApplication returns Nothing when the entity carries
                                 ' no xdata under that name.
@@ -707,7 +711,10 @@ Namespace PelneNo
                         ' stay in the list.
                         For Each entry As acDbServ.DBDictionaryEntry In mlDict
                             Dim pObj As acDbServ.MLeaderStyle = DirectCast(entry.Value.GetObject(0, False), acDbServ.MLeaderStyle)
-                            foundMultiLeaderStyle.Add(pObj.Id)
+                            ' The current style and styles still referenced are never queued.
+                            If pObj.Id <> acDatabase.MLeaderstyle AndAlso pObj.ReferenceCount <= 0 Then
+                                foundMultiLeaderStyle.Add(pObj.Id)
+                            End If
                         Next
                     Catch
                         Debug.Assert(False)
@@ -738,7 +745,10 @@ Namespace PelneNo
                     ' The cast acts as a type check. An entry that is not an MlineStyle throws out
                     ' of the method before anything is erased.
                     Dim mlStyle As acDbServ.MlineStyle = DirectCast(entry.Value.GetObject(0, False), acDbServ.MlineStyle)
-                    foundMlineStyles.Add(entry.Value)
+                    ' The current style and styles still referenced are never queued.
+                    If entry.Value <> acDatabase.CmlstyleID AndAlso mlStyle.ReferenceCount <= 0 Then
+                        foundMlineStyles.Add(entry.Value)
+                    End If
                 Next
                 acTrans.Commit()
             End Using
@@ -766,7 +776,10 @@ Namespace PelneNo
                 Dim tableStyleDict As acDbServ.DBDictionary = TryCast(acTrans.GetObject(acDatabase.TableStyleDictionaryId, 0, False), acDbServ.DBDictionary)
                 For Each entry As acDbServ.DBDictionaryEntry In tableStyleDict
                     Dim tableStyle As acDbServ.TableStyle = TryCast(acTrans.GetObject(entry.Value, 0, False), acDbServ.TableStyle)
-                    foundStyles.Add(tableStyle.Id)
+                    ' The current style and styles still referenced are never queued.
+                    If tableStyle.Id <> acDatabase.Tablestyle AndAlso tableStyle.ReferenceCount <= 0 Then
+                        foundStyles.Add(tableStyle.Id)
+                    End If
                 Next
                 acTrans.Commit()
             End Using

@@ -16,6 +16,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Clayer As ObjectId
         Public Property Textstyle As ObjectId
         Public Property Dimstyle As ObjectId
+        Public Property MLeaderstyle As ObjectId
+        Public Property Tablestyle As ObjectId
+        Public Property CmlstyleID As ObjectId
 
         ''' <summary>
         ''' A new drawing. With buildDefaultDrawing it holds what a blank drawing holds: *Model_Space and
