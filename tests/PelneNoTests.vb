@@ -196,8 +196,10 @@ Public Class PelneNoTests
         Dim db As Database = doc.Database
         Dim idUsed As ObjectId = AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "USED"})
         AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "UNUSED"})
+        ' A layer used only inside a block definition stays.
+        Dim idInBlock As ObjectId = AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "INBLOCK"})
         AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "EMPTY"})
-        AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "FULL"}, New Line(Point3d.Origin, New Point3d(1, 1, 0)))
+        AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "FULL"}, New Line(Point3d.Origin, New Point3d(1, 1, 0)) With {.LayerId = idInBlock})
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_USED"})
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_UNUSED"})
         ' A polyline's doubled vertex counts for that polyline only.
@@ -218,7 +220,7 @@ Public Class PelneNoTests
         End Using
 
         DrawingCleanup.Purge(DrawingCleanup.PurgeItem.Layers Or DrawingCleanup.PurgeItem.Blocks)
-        Assert.Equal({"0", "USED"}, LayerNames(db))
+        Assert.Equal({"0", "USED", "INBLOCK"}, LayerNames(db))
         Dim blockTable As BlockTable = Open(Of BlockTable)(db.BlockTableId)
         Assert.False(blockTable.Has("EMPTY"))
         Assert.True(blockTable.Has("FULL"))

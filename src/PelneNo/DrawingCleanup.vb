@@ -463,11 +463,12 @@ Namespace PelneNo
                         Continue For
                     End If
 
-                    ' A layer counts as used as soon as one selected entity sits on it.
+                    ' A layer counts as used as soon as one entity of any block record, layouts and
+                    ' block definitions alike, sits on it.
                     entCount = 0
-                    Dim sset = acApp.DocumentManager.MdiActiveDocument.Editor.SelectAll()
-                    If sset.Status = acEdit.PromptStatus.OK Then
-                        Dim entIds As acDbServ.ObjectId() = sset.Value.GetObjectIds()
+                    Dim entIds As New acDbServ.ObjectIdCollection()
+                    AllEntityIds(entIds, acDatabase, tr)
+                    If entIds.Count > 0 Then
                         For Each entId As acDbServ.ObjectId In entIds
                             Dim ent As acDbServ.Entity = DirectCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
                             ' String.Compare without options compares case-sensitively.
@@ -481,7 +482,7 @@ Namespace PelneNo
                             Continue For
                         End If
                     End If
-                    ' Also reached when SelectAll finds no entities. In an empty drawing, every
+                    ' Also reached when the drawing holds no entities. In an empty drawing, every
                     ' layer except the current one and 0 is queued.
                     foundLayers.Add(layerId)
                     tr.Commit()
@@ -517,9 +518,9 @@ Namespace PelneNo
                 If pLayerTableRecord IsNot Nothing Then
                     Dim layerEntCount As Integer = 0
 
-                    Dim sset = acApp.DocumentManager.MdiActiveDocument.Editor.SelectAll()
-                    If sset.Status = acEdit.PromptStatus.OK Then
-                        Dim entIds As acDbServ.ObjectId() = sset.Value.GetObjectIds()
+                    Dim entIds As New acDbServ.ObjectIdCollection()
+                    AllEntityIds(entIds, acDatabase, acTrans)
+                    If entIds.Count > 0 Then
                         For Each entId As acDbServ.ObjectId In entIds
                             Dim ent As acDbServ.Entity = DirectCast(acTrans.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
 
@@ -574,8 +575,9 @@ Namespace PelneNo
                 For Each objId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.LinetypeTableRecord)))
                     Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.LinetypeTableRecord)
 
-                    ' These three names are kept by exact, case-sensitive match.
-                    If pLinetypeTableRecord.Name = "ByLayer" OrElse pLinetypeTableRecord.Name = "ByBlock" OrElse pLinetypeTableRecord.Name = "Continuous" Then
+                    ' These three names are kept by exact, case-sensitive match, and linetypes still
+                    ' referenced are kept too.
+                    If pLinetypeTableRecord.Name = "ByLayer" OrElse pLinetypeTableRecord.Name = "ByBlock" OrElse pLinetypeTableRecord.Name = "Continuous" OrElse pLinetypeTableRecord.ReferenceCount > 0 Then
                         Continue For
                     End If
                     foundLinetypes.Add(pLinetypeTableRecord)
@@ -611,12 +613,14 @@ Namespace PelneNo
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 For Each objId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.DimStyleTableRecord)))
-                    ' The current dimension style is never queued.
+                    ' The current dimension style and styles still referenced are never queued.
                     If objId = acDatabase.Dimstyle Then
                         Continue For
                     End If
                     Dim pDimStyleTableRecord As acDbServ.DimStyleTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.DimStyleTableRecord)
-                    foundDimstyles.Add(pDimStyleTableRecord.Id)
+                    If pDimStyleTableRecord.ReferenceCount <= 0 Then
+                        foundDimstyles.Add(pDimStyleTableRecord.Id)
+                    End If
                 Next
                 acTrans.Commit()
             End Using
@@ -805,12 +809,14 @@ Namespace PelneNo
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 ' RXObject.GetClass and RXClass.GetClass resolve to the same runtime class.
                 For Each objId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXObject.GetClass(GetType(acDbServ.TextStyleTableRecord)))
-                    ' The current text style is never queued.
+                    ' The current text style and styles still referenced are never queued.
                     If objId = acDatabase.Textstyle Then
                         Continue For
                     End If
                     Dim pTextStyle As acDbServ.TextStyleTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.TextStyleTableRecord)
-                    foundTextStyles.Add(pTextStyle.Id)
+                    If pTextStyle.ReferenceCount <= 0 Then
+                        foundTextStyles.Add(pTextStyle.Id)
+                    End If
                 Next
                 acTrans.Commit()
             End Using
