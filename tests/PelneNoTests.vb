@@ -196,10 +196,12 @@ Public Class PelneNoTests
         Dim db As Database = doc.Database
         Dim idUsed As ObjectId = AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "USED"})
         AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "UNUSED"})
-        ' A layer used only inside a block definition stays.
+        ' A layer and an application used only inside a block definition stay.
         Dim idInBlock As ObjectId = AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "INBLOCK"})
         AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "EMPTY"})
-        AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "FULL"}, New Line(Point3d.Origin, New Point3d(1, 1, 0)) With {.LayerId = idInBlock})
+        Dim lnInBlock As New Line(Point3d.Origin, New Point3d(1, 1, 0)) With {.LayerId = idInBlock}
+        AddRecord(db.BlockTableId, New BlockTableRecord With {.Name = "FULL"}, lnInBlock)
+        AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_INBLOCK"})
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_USED"})
         AddRecord(db.RegAppTableId, New RegAppTableRecord With {.Name = "APP_UNUSED"})
         ' A polyline's doubled vertex counts for that polyline only.
@@ -216,6 +218,7 @@ Public Class PelneNoTests
         Using tr As Transaction = db.TransactionManager.StartTransaction()
             tr.GetObject(ids(0), OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "APP_USED"), New TypedValue(1000, "x"))
             tr.GetObject(idViewport, OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "ACAD"), New TypedValue(1000, "x"))
+            tr.GetObject(lnInBlock.ObjectId, OpenMode.ForWrite).XData = New ResultBuffer(New TypedValue(1001, "APP_INBLOCK"), New TypedValue(1000, "x"))
             tr.Commit()
         End Using
 
@@ -229,7 +232,7 @@ Public Class PelneNoTests
         DrawingCleanup.Purge(DrawingCleanup.PurgeItem.ApplicationName, 2, db)
         Dim regApps As RegAppTable = Open(Of RegAppTable)(db.RegAppTableId)
         Assert.False(regApps.Has("APP_UNUSED"))
-        Assert.True(regApps.Has("APP_USED") AndAlso regApps.Has("ACAD"))
+        Assert.True(regApps.Has("APP_USED") AndAlso regApps.Has("ACAD") AndAlso regApps.Has("APP_INBLOCK"))
 
         DrawingCleanup.ZeroLengthCurves()
         Assert.Equal({False, True, False, True}, ids.Select(Function(id) id.IsErased))

@@ -217,13 +217,12 @@ Namespace PelneNo
                     End If
 
                     Dim regAppUsed As Boolean = False
-                    ' SelectAll reads the active document's editor, not acDatabase, so usage is
-                    ' checked against the active drawing. Entities inside block definitions are
-                    ' not in the set. This selection runs once per registered application, so the
-                    ' cost grows with applications times entities.
-                    Dim sset = acApp.DocumentManager.MdiActiveDocument.Editor.SelectAll()
-                    If sset.Status = acEdit.PromptStatus.OK Then
-                        Dim entIds As acDbServ.ObjectId() = sset.Value.GetObjectIds()
+                    ' The entities of every block record of acDatabase, layouts and block
+                    ' definitions alike, are read. This runs once per registered application, so
+                    ' the cost grows with applications times entities.
+                    Dim entIds As New acDbServ.ObjectIdCollection()
+                    AllEntityIds(entIds, acDatabase, tr)
+                    If entIds.Count > 0 Then
                         For Each entId As acDbServ.ObjectId In entIds
                             Dim ent As acDbServ.Entity = DirectCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
 
@@ -271,7 +270,7 @@ Namespace PelneNo
                         Next
                     End If
 
-                    ' When SelectAll finds nothing, as in an empty drawing, regAppUsed stays False
+                    ' When there are no entities, as in an empty drawing, regAppUsed stays False
                     ' and the application is queued for erase.
                     If Not regAppUsed Then
                         foundRegisterdApplications.Add(regAppRecord.Name)
