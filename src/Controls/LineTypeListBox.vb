@@ -27,8 +27,9 @@ Namespace Controls
 
         Private Sub lstLineType_DrawItem(a As Object, b As System.Windows.Forms.DrawItemEventArgs) Handles lstLineType.DrawItem
             With b
-                ' Rows past Bibliotheek.lijnen are left undrawn.
-                If .Index > Bibliotheek.lijnen Then
+                ' Rows past Bibliotheek.lijnen, and index -1 (an empty list with focus), are left
+                ' undrawn.
+                If .Index > Bibliotheek.lijnen OrElse .Index < 0 Then
                     Exit Sub
                 End If
 
