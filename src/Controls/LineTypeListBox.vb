@@ -8,32 +8,32 @@ Namespace Controls
             End Get
         End Property
 
-        Private Sub Lines_SelectedIndexChanged(a As Object, b As EventArgs) Handles lstLineType.SelectedIndexChanged
+        Private Sub Lines_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstLineType.SelectedIndexChanged
             ' Handlers receive Nothing as the event arguments, so they must not read e.
             RaiseEvent SelectionChanged(Me, Nothing)
         End Sub
 
         Public Event SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
-        Private Sub Lines_GotFocus(ByVal a As Object, ByVal b As System.EventArgs) Handles lstLineType.GotFocus
+        Private Sub Lines_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstLineType.GotFocus
             lstLineType.DrawMode = Windows.Forms.DrawMode.OwnerDrawVariable
         End Sub
 
-        Private Sub lstLineType_MeasureItem(a As Object, b As System.Windows.Forms.MeasureItemEventArgs) Handles lstLineType.MeasureItem
+        Private Sub lstLineType_MeasureItem(sender As Object, e As System.Windows.Forms.MeasureItemEventArgs) Handles lstLineType.MeasureItem
             ' Each row takes the height of its own preview bitmap, so Bibliotheek.sniplijst must
             ' hold one entry per list item, in the same order.
-            b.ItemHeight = Bibliotheek.sniplijst(b.Index).Bitmap.Size.Height
+            e.ItemHeight = Bibliotheek.sniplijst(e.Index).Bitmap.Size.Height
         End Sub
 
-        Private Sub lstLineType_DrawItem(a As Object, b As System.Windows.Forms.DrawItemEventArgs) Handles lstLineType.DrawItem
-            With b
+        Private Sub lstLineType_DrawItem(sender As Object, e As System.Windows.Forms.DrawItemEventArgs) Handles lstLineType.DrawItem
+            With e
                 ' Rows past Bibliotheek.lijnen, and index -1 (an empty list with focus), are left
                 ' undrawn.
                 If .Index > Bibliotheek.lijnen OrElse .Index < 0 Then
                     Exit Sub
                 End If
 
-                If a.SelectionMode = SelectionMode.None Then
+                If sender.SelectionMode = SelectionMode.None Then
                     .DrawBackground()
                     Exit Sub
                 End If

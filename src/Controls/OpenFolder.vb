@@ -45,7 +45,7 @@ Public Class OpenFolder
         End Set
     End Property
 
-    Private Sub Selected(ByVal a As Object, ByVal b As System.EventArgs)
+    Private Sub Selected(ByVal sender As Object, ByVal e As System.EventArgs)
 
     End Sub
 

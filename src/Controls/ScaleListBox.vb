@@ -22,7 +22,7 @@ Public Class ScaleListBox
 #End Region
 #Region "Methods"
 
-    Private Sub Selected(ByVal a As Object, ByVal b As System.EventArgs) Handles lstScale.SelectedIndexChanged
+    Private Sub Selected(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstScale.SelectedIndexChanged
         'Pass it up
         RaiseEvent SelectedIndexChanged()
     End Sub
