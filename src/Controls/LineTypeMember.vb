@@ -60,8 +60,8 @@ Namespace Controls
         ''' </summary>
         Public Sub New(ByVal sFile As String, ByVal lWidth As Integer, ByVal lHeight As Integer)
 
-            Dim sTmp As String
-            Dim aTmp As Array
+            Dim sDirectory As String
+            Dim aSegments As Array
             Dim lineIndex As Integer
 
             If System.IO.File.Exists(sFile) Then
@@ -71,17 +71,17 @@ Namespace Controls
             Else
                 _bmpLijntype = New Bitmap(lWidth, lHeight)
             End If
-            sTmp = (System.IO.Path.GetDirectoryName(sFile))
-            _sFile = Trim(Replace(sFile, Trim(sTmp) & "\", ""))
-            aTmp = Split(sFile, "\")
+            sDirectory = (System.IO.Path.GetDirectoryName(sFile))
+            _sFile = Trim(Replace(sFile, Trim(sDirectory) & "\", ""))
+            aSegments = Split(sFile, "\")
             ' A path with more than two segments returns early and leaves Naam and Omschrijving as
             ' Nothing.
-            If aTmp.Length > 2 Then
+            If aSegments.Length > 2 Then
                 Return
             End If
             ' The match is case-sensitive. Any other prefix leaves Naam as Nothing and
             ' Omschrijving as "Lijn".
-            Select Case CStr(aTmp.GetValue(0))
+            Select Case CStr(aSegments.GetValue(0))
                 Case "abs"
                     _sLinetype = "Absolute"
                 Case "rel"
@@ -90,7 +90,7 @@ Namespace Controls
             If _sLinetype = "Relative" Then
                 ' The second segment must be an integer, otherwise CInt throws. A bare "rel" has
                 ' no second segment, so GetValue throws.
-                lineIndex = CInt(CStr(aTmp.GetValue(1)))
+                lineIndex = CInt(CStr(aSegments.GetValue(1)))
                 ' D2 pads to at least two digits: 7 becomes "07" and 123 stays "123".
                 _sDescription = "Lijn " & " - " & lineIndex.ToString("D2")
             Else
