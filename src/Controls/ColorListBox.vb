@@ -57,10 +57,10 @@ Public Class ColorListBox
 
             Dim intTextGap As Int32 = e.Bounds.Height \ 6
 
-            Dim Line As New ColorMember(CType(lstColor.Items(e.Index), ColorMember).Text, CType(lstColor.Items(e.Index), ColorMember).Index)
+            Dim entry As New ColorMember(CType(lstColor.Items(e.Index), ColorMember).Text, CType(lstColor.Items(e.Index), ColorMember).Index)
 
             ' Index must fit in a Short for CShort, or an OverflowException is thrown.
-            Dim cmEntryColour As Autodesk.AutoCAD.Colors.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, CShort(Line.Index))
+            Dim cmEntryColour As Autodesk.AutoCAD.Colors.Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(ColorMethod.ByColor, CShort(entry.Index))
 
             Using brush As New SolidBrush(cmEntryColour.ColorValue)
                 e.Graphics.FillRectangle(brush, e.Bounds)
@@ -94,12 +94,12 @@ Public Class ColorListBox
     End Function
 
     Private Sub KeyPressed(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstColor.KeyPress
-        Dim I As Integer
-        I = lstColor.SelectedIndex
+        Dim index As Integer
+        index = lstColor.SelectedIndex
         ' Each key moves the selection up one; from index 0 it becomes -1 and clears the
         ' selection.
-        If I > -1 Then I -= 1
-        lstColor.SelectedIndex = I
+        If index > -1 Then index -= 1
+        lstColor.SelectedIndex = index
     End Sub
 
 End Class
