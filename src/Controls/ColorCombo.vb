@@ -44,7 +44,7 @@ Public Class ColorCombo
     ''' DrawMode is OwnerDrawVariable, so every item's height comes from here, and all items get 22
     ''' pixels.
     ''' </summary>
-    Private Sub userColorCombo1_MeasureItem(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles cboColor.MeasureItem
+    Private Sub cboColor_MeasureItem(ByVal sender As Object, ByVal e As System.Windows.Forms.MeasureItemEventArgs) Handles cboColor.MeasureItem
         e.ItemHeight = 22
     End Sub
 

@@ -17,8 +17,8 @@ Public Class LineWeightListBox
 
     Private Sub LineWeightListBox_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
         If (Not (Me.lstWeight Is Nothing)) Then
-            RemoveHandler Me.lstWeight.MeasureItem, AddressOf Me.lwLineWeight_MeasureItem
-            RemoveHandler Me.lstWeight.DrawItem, AddressOf Me.lwLineWeight_DrawItem
+            RemoveHandler Me.lstWeight.MeasureItem, AddressOf Me.lstWeight_MeasureItem
+            RemoveHandler Me.lstWeight.DrawItem, AddressOf Me.lstWeight_DrawItem
             Me.lstWeight.Dispose()
         End If
     End Sub
@@ -47,7 +47,7 @@ Public Class LineWeightListBox
         End If
     End Sub
 
-    Private Sub lwLineWeight_MeasureItem(sender As Object, e As MeasureItemEventArgs) Handles lstWeight.MeasureItem
+    Private Sub lstWeight_MeasureItem(sender As Object, e As MeasureItemEventArgs) Handles lstWeight.MeasureItem
         ' Every item must be a LineWeightMember, or this cast fails.
         Dim nIndex As Long = CType(Me.lstWeight.Items(e.Index), LineWeightMember).Index
 
@@ -61,7 +61,7 @@ Public Class LineWeightListBox
         e.ItemHeight = nHeight
     End Sub
 
-    Private Sub lwLineWeight_DrawItem(sender As Object, e As DrawItemEventArgs) Handles lstWeight.DrawItem
+    Private Sub lstWeight_DrawItem(sender As Object, e As DrawItemEventArgs) Handles lstWeight.DrawItem
         ' An empty list still asks to draw with index -1, which has no item.
         If e.Index < 0 Then Return
         Dim nIndex As Long = CType(Me.lstWeight.Items(e.Index), LineWeightMember).Index
