@@ -19,7 +19,7 @@ Public Class TextStyle
     Private Sub lstTextStyle_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstTextStyle.SelectedIndexChanged
         ' Forwards the original sender unchanged, so the host sees the event's source rather than
         ' this control.
-        RaiseEvent SelectedTextStyle(DirectCast(sender, Object))
+        RaiseEvent SelectedTextStyle(sender)
     End Sub
 End Class
 End Namespace
