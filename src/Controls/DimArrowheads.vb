@@ -55,9 +55,9 @@ Public Class DimArrowheads
 
         'Draw the arrowhead symbol, which is actually written in the number.
         'Change font to ISO standard based on font shipped with BraveRen (BraveRen.otf)
-        Using MyFont As Font = New Font("BraveRen", 13), NameFont As New Font("Arial", 12)
+        Using SymbolFont As Font = New Font("BraveRen", 13), NameFont As New Font("Arial", 12)
             'Draw number corresponding to mtext symbol.
-            gMain.DrawString(ArrowheadNames(CInt(lstArrowHead.Items(e.Index))), MyFont, Brushes.Black, 13, e.Bounds.Y + 1)
+            gMain.DrawString(ArrowheadNames(CInt(lstArrowHead.Items(e.Index))), SymbolFont, Brushes.Black, 13, e.Bounds.Y + 1)
 
             gMain.DrawString(CStr(lstArrowHead.Items(e.Index)), NameFont, Brushes.Black, 120, e.Bounds.Y + 0)
         End Using
