@@ -28,16 +28,15 @@ Public Class Functions
     End Function
 
     ''' <summary>
-    ''' Returns Atan2(dy, dx) in radians, within (-π, π]. dVector holds the X difference and dAngle
-    ''' the Y difference. Equal points give 0.
+    ''' Returns Atan2(dy, dx) in radians, within (-π, π]. Equal points give 0.
     ''' </summary>
     Public Shared Function AngleFromXAxis(ByVal pt1 As Autodesk.AutoCAD.Geometry.Point2d, _
                                           ByVal pt2 As Autodesk.AutoCAD.Geometry.Point2d) As Double
-        Dim dVector As Double
-        Dim dAngle As Double
-        dVector = pt2.X - pt1.X
-        dAngle = pt2.Y - pt1.Y
-        AngleFromXAxis = Math.Atan2(dAngle, dVector)
+        Dim dx As Double
+        Dim dy As Double
+        dx = pt2.X - pt1.X
+        dy = pt2.Y - pt1.Y
+        AngleFromXAxis = Math.Atan2(dy, dx)
     End Function
 
     Public Shared Function DegreesToRadians(ByVal dValue As Double) As Double
