@@ -225,20 +225,20 @@ Public Class Functions
                 hasTransform = True
             End If
             If hasTransform Then
-                Dim tideal As Autodesk.AutoCAD.Geometry.Matrix3d
+                Dim mTransform As Autodesk.AutoCAD.Geometry.Matrix3d
                 Select Case CoordinateSystem
                     Case Functions.CoordinateSystem.WCS
                         ' The entity's geometry is in WCS already, so the WCS option keeps it and
                         ' the UCS option applies the inverse UCS matrix (WCS to UCS). Transforming
                         ' a vector ignores the matrix translation.
-                        tideal = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
+                        mTransform = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
                     Case Functions.CoordinateSystem.UCS
-                        tideal = ed.CurrentUserCoordinateSystem.Inverse
+                        mTransform = ed.CurrentUserCoordinateSystem.Inverse
                     Case Else
-                        tideal = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
+                        mTransform = Autodesk.AutoCAD.Geometry.Matrix3d.Identity
 
                 End Select
-                edvl = edvl.TransformBy(tideal)
+                edvl = edvl.TransformBy(mTransform)
                 ' Only X and Y are kept, so any Z component from the transform is discarded.
                 vl = New Autodesk.AutoCAD.Geometry.Point3d(edvl.X, edvl.Y, 0)
             End If
