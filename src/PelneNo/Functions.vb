@@ -332,7 +332,7 @@ Public Class Functions
             StringToHandle = New Autodesk.AutoCAD.DatabaseServices.Handle(lValue)
         Else
             ' Unparsable input returns the default Handle instead of throwing.
-            StringToHandle = CType(Nothing, Autodesk.AutoCAD.DatabaseServices.Handle)
+            StringToHandle = Nothing
         End If
     End Function
 
