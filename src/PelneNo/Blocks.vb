@@ -46,7 +46,7 @@ Public Class Blocks
     ''' </summary>
     Public Shared Function InsertBlock(ByVal sBlockName As String, ByVal dScale As Double, ByVal dRotation As Double, ByVal pInsertion As Point3d, ByVal htAttData As Hashtable, _
                                        ByVal idLayer As ObjectId) As ObjectId
-        Dim idBTR As New ObjectId
+        Dim idBlockRef As New ObjectId
 
         Dim db As Database = HostApplicationServices.WorkingDatabase
         Dim ed As Editor = Currentdocument.Editor
@@ -62,7 +62,7 @@ Public Class Blocks
 
             ' CurrentSpaceId is whichever space is active, so this can be a paper space layout as
             ' well as model space.
-            Dim modelspace As BlockTableRecord _
+            Dim currentSpace As BlockTableRecord _
             = DirectCast(db.CurrentSpaceId.GetObject _
             (OpenMode.ForWrite), BlockTableRecord)
 
@@ -80,7 +80,7 @@ Public Class Blocks
                 br.LayerId = idLayer
             End If
 
-            modelspace.AppendEntity(br)
+            currentSpace.AppendEntity(br)
 
             acTrans.AddNewlyCreatedDBObject(br, True)
 
@@ -105,11 +105,11 @@ Public Class Blocks
 
             ' The id is read after Commit. By then br is database-resident, so the id stays valid
             ' once the transaction is disposed.
-            idBTR = br.Id
+            idBlockRef = br.Id
 
             ed.UpdateScreen()
         End Using
-        Return idBTR
+        Return idBlockRef
     End Function
 
     Public Shared Sub InsertBlockWithJig(ByVal sBlockName As String, ByVal dScale As Double)
