@@ -122,17 +122,17 @@ Public Class Blocks
         Dim db As Database = HostApplicationServices.WorkingDatabase
         Dim ed As Editor = Currentdocument.Editor
 
-        Dim pPINTR As New PromptPointOptions("Point where the block is to be inserted")
-        Dim pOPR As PromptPointResult = ed.GetPoint(pPINTR)
+        Dim pPtOpts As New PromptPointOptions("Point where the block is to be inserted")
+        Dim pPtRes As PromptPointResult = ed.GetPoint(pPtOpts)
         ' A cancelled or failed pick returns before the document is locked or a transaction is
         ' started.
-        If pOPR.Status <> (PromptStatus.OK) Then
+        If pPtRes.Status <> (PromptStatus.OK) Then
             Return
         End If
 
-        Dim ppinsr As Point3d = pOPR.Value
+        Dim pInsertion As Point3d = pPtRes.Value
 
-        Dim sVar As String = AcadApp.GetSystemVariable("ANGDIR")
+        Dim sAngDir As String = AcadApp.GetSystemVariable("ANGDIR")
 
         Using docLock As DocumentLock = Currentdocument.LockDocument(), acTrans As Transaction = db.TransactionManager.StartTransaction()
             Dim bkTable As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
@@ -144,15 +144,15 @@ Public Class Blocks
                 Dim btr As BlockTableRecord = acTrans.GetObject(idBTR, OpenMode.ForRead)
 
                 ' btr = defined block
-                ' ppinsr = insert point
+                ' pInsertion = insert point
                 If dDefaultRot = Nothing Then dDefaultRot = 0
                 ' dDefaultRot = 0, block rotation
                 ' dScale = block scale
 
                 ' Start the custom BlockJig.
-                Dim jig As BlockJig = New BlockJig(btr, ppinsr, dDefaultRot, dScale)
+                Dim jig As BlockJig = New BlockJig(btr, pInsertion, dDefaultRot, dScale)
                 Dim dblockrot As Double = jig.rotation
-                If sVar = "0" Then
+                If sAngDir = "0" Then
                     dblockrot = -dblockrot
                 End If
 
