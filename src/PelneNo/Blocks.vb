@@ -181,17 +181,16 @@ Public Class Blocks
 #Region "functions for building and unpacking attributes"
 
     Public Shared Sub AddBlockAttribute(ByRef br As BlockReference, ByRef btr As BlockTableRecord, ByRef acTrans As Transaction)
-        Dim btrx As Entity
+        Dim ent As Entity
         Dim attdef As AttributeDefinition
 
         'Loop through entities in the block table record
         For Each idEnt As ObjectId In btr
-            Dim enta As Entity = acTrans.GetObject(idEnt, OpenMode.ForRead)
-            btrx = enta
+            ent = acTrans.GetObject(idEnt, OpenMode.ForRead)
             'Look for attribute definitions
-            If btrx Is Nothing = False Then
-                If TypeOf btrx Is AttributeDefinition Then
-                    attdef = btrx
+            If ent Is Nothing = False Then
+                If TypeOf ent Is AttributeDefinition Then
+                    attdef = ent
                     ' Constant attributes live only in the block definition and get no
                     ' AttributeReference on the insert.
                     If attdef.Constant Then
@@ -213,18 +212,17 @@ Public Class Blocks
     End Sub
 
     Public Shared Sub FillBlockAttributes(ByRef br As BlockReference, ByRef btr As BlockTableRecord, ByRef acTrans As Transaction, ByVal htAttData As Hashtable)
-        Dim btrx As Entity
+        Dim ent As Entity
         Dim attdef As AttributeDefinition
 
         If Not br.AttributeCollection Is Nothing Then
             'Loop through entities in the block table record
             For Each idEnt As ObjectId In btr
-                Dim enta As Entity = acTrans.GetObject(idEnt, OpenMode.ForRead)
-                btrx = enta
+                ent = acTrans.GetObject(idEnt, OpenMode.ForRead)
                 'Look for attribute definitions
-                If btrx Is Nothing = False Then
-                    If TypeOf btrx Is AttributeDefinition Then
-                        attdef = btrx
+                If ent Is Nothing = False Then
+                    If TypeOf ent Is AttributeDefinition Then
+                        attdef = ent
                         ' Constant definitions have no reference on br to fill.
                         If attdef.Constant Then
                             'Skip const
