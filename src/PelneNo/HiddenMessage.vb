@@ -200,12 +200,12 @@ ErrorHandler:
     Shared Sub New()
         Dim sDirectory As String
         Dim sFullPath As String
-        Dim sConfigFile As String
+        Dim sSubFolder As String
 
         sDirectory = System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-        sConfigFile = "\RenvaVo"
+        sSubFolder = "\RenvaVo"
 
-        sDirectory = sDirectory + sConfigFile
+        sDirectory = sDirectory + sSubFolder
 
         sFullPath = System.IO.Path.Combine(sDirectory, "HiddenMessages.XML")
         m_sFullPath = sFullPath
