@@ -219,7 +219,7 @@ ErrorHandler:
         ' file is written here; Save writes it in that folder.
         If Not System.IO.File.Exists(sFullPath) Then
             System.IO.Directory.CreateDirectory(sDirectory)
-            SaveMsg()
+            CreateEmptyList()
 
         Else
             m_elHiddenMessages = XElement.Load(sFullPath)
@@ -228,7 +228,7 @@ ErrorHandler:
 
     End Sub
 
-    Private Shared Sub SaveMsg()
+    Private Shared Sub CreateEmptyList()
         Dim uDoc As XmlDocument
         Dim uEl As XmlElement
 
