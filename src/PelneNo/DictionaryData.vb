@@ -105,8 +105,8 @@ Public Class DictionaryData
                 ' they are left as they are.
                 _dictKVPs.Clear()
                 Dim dictId As ObjectId = acDict.GetAt(_dictName)
-                Dim colorDict As DBDictionary = dictId.GetObject(OpenMode.ForRead)
-                For Each item As DBDictionaryEntry In colorDict
+                Dim cmdDict As DBDictionary = dictId.GetObject(OpenMode.ForRead)
+                For Each item As DBDictionaryEntry In cmdDict
                     Dim strKey As String = item.Key
                     Dim currId As ObjectId = item.Value
 
