@@ -113,10 +113,10 @@ Public Class DictionaryData
                     Dim acXrec As Xrecord
                     acXrec = currId.GetObject(OpenMode.ForRead)
                     Dim thisData() As TypedValue = acXrec.Data.AsArray()
-                    Dim str As String = thisData(0).Value.ToString
+                    Dim strValue As String = thisData(0).Value.ToString
                     ' Add would throw on a repeated key, but keys taken from one DBDictionary are
                     ' unique.
-                    _dictKVPs.Add(strKey, str)
+                    _dictKVPs.Add(strKey, strValue)
                 Next
             End If
         End If
