@@ -96,8 +96,7 @@ Namespace PelneNo
         ''' </summary>
         Public Shared ReadOnly Property Is64() As Boolean
             Get
-                Dim v As String = System.Runtime.InteropServices.Marshal.SizeOf(GetType(System.IntPtr)).ToString
-                Select Case v
+                Select Case System.Runtime.InteropServices.Marshal.SizeOf(GetType(System.IntPtr)).ToString
                     Case "4"
                         Return False
                     Case "8"
