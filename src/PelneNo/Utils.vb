@@ -162,8 +162,8 @@ Namespace PelneNo
 
         <DllImport("accore.dll", EntryPoint:="acedGetEnv", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function acedGetEnv(
-                                            ByVal p0 As String,
-                                            ByVal p1 As System.Text.StringBuilder) As Integer
+                                            ByVal sName As String,
+                                            ByVal sbValue As System.Text.StringBuilder) As Integer
 
         End Function
 
@@ -177,8 +177,8 @@ Namespace PelneNo
 
         <DllImport("accore.dll", EntryPoint:="acedSetEnv", CharSet:=CharSet.Unicode, CallingConvention:=CallingConvention.Cdecl)>
         Private Shared Function acedSetEnv(
-                                            ByVal p0 As String,
-                                            ByVal p1 As String) As Integer
+                                            ByVal sName As String,
+                                            ByVal sValue As String) As Integer
 
         End Function
         Public Shared Function GetEnvironmentVariable(ByVal var As String) As String
