@@ -28,7 +28,6 @@ Public Class CommonUtilsTests
         Return sPath
     End Function
 
-    ' J1
     <Fact>
     Public Sub Conversion_ReadsAndWritesNumbersAndDates()
         Assert.Equal(12.5, Conversion.StrToDbl("12,5 mm"))
@@ -61,7 +60,6 @@ Public Class CommonUtilsTests
         Assert.Equal(Nothing, Conversion.StrToDate(Nothing))
     End Sub
 
-    ' J3
     <Fact>
     Public Sub CheckNull_GivesTheFieldOrTheDefault()
         Dim dtTable As New DataTable
@@ -85,7 +83,6 @@ Public Class CommonUtilsTests
         Assert.True(CommonUtils.Data.CheckNull(drEmpty, "Done", True))
     End Sub
 
-    ' J6
     <Fact>
     Public Sub Key_ParsesWritesEncryptedAndClears()
         Dim oKey As New Key("[AB][42][main]")
@@ -116,7 +113,6 @@ Public Class CommonUtilsTests
         Assert.Equal(sAll & sAll, Encryption.Decrypt(Encryption.Encrypt(sAll & sAll)))
     End Sub
 
-    ' J7
     <Fact>
     Public Sub Files_DialogsAndNames()
         Dim sFolder As String = NewFolder()
@@ -136,7 +132,6 @@ Public Class CommonUtilsTests
         Assert.Throws(Of DirectoryNotFoundException)(Function() Files.GetFiles(Path.Combine(sFolder, "none"), "*.*"))
     End Sub
 
-    ' J8
     <Fact>
     Public Sub ExcelData_LoadsTheActiveSheet()
         Assert.IsType(Of Microsoft.Office.Interop.Excel.Application)(New Excel().ExcelObject)
@@ -162,7 +157,6 @@ Public Class CommonUtilsTests
         Assert.Equal(0, oData.Data.Rows.Count)
     End Sub
 
-    ' J9
     <Fact>
     Public Sub Utils_KeepsAndRestoresTheExpandedNodes()
         Dim trvTree As New TreeView
@@ -183,7 +177,6 @@ Public Class CommonUtilsTests
         Assert.Equal({True, False, True}, trvOther.Nodes.Cast(Of TreeNode)().Select(Function(n) n.IsExpanded))
     End Sub
 
-    ' J10
     <Fact>
     Public Sub FtpClient_KeepsSitesByHostName()
         Dim sHost As String = "ftp." & Guid.NewGuid().ToString("N") & ".test"

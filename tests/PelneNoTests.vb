@@ -8,7 +8,7 @@ Imports RenvaVo.Components.PelneNo
 Imports RenvaVo.Components.StagService
 
 ''' <summary>
-''' The PelneNo jobs (J19-J33), each run in a new drawing of the AutoCAD stand-in. The active
+''' Calls into PelneNo, each run in a new drawing of the AutoCAD stand-in. The active
 ''' document and Settings are shared, so these tests share the "AutoCAD" collection.
 ''' </summary>
 <Collection("AutoCAD")>
@@ -80,9 +80,9 @@ Public Class PelneNoTests
     End Function
 #End Region
 
-#Region "Jobs"
+#Region "Library calls"
     <Fact>
-    Public Sub J19_AngleMath()
+    Public Sub Functions_AngleMath()
         Dim doc As Document = NewDrawing()
         Assert.Equal(Math.PI / 2, Functions.AngleFromXAxis(New Point3d(1, 1, 5), New Point3d(1, 3, 0)), 9)
         Assert.Equal(-3 * Math.PI / 4, Functions.AngleFromXAxis(New Point2d(0, 0), New Point3d(-1, -1, 0)), 9)
@@ -98,7 +98,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J20_PickedObjects()
+    Public Sub Functions_PickedObjects()
         Dim doc As Document = NewDrawing()
         Dim pl As New Polyline()
         pl.AddVertexAt(0, New Point2d(0, 0), 0, 0, 0)
@@ -140,7 +140,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J21_InsertBlock()
+    Public Sub Blocks_InsertBlock()
         Dim doc As Document = NewDrawing()
         Dim idDoor As ObjectId = AddDoorBlocks(doc.Database)
         Dim idLayer As ObjectId = AddRecord(doc.Database.LayerTableId, New LayerTableRecord With {.Name = "DOORS"})
@@ -169,7 +169,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J22_InsertBlockWithJig()
+    Public Sub Blocks_InsertBlockWithJig()
         Dim doc As Document = NewDrawing()
         AddDoorBlocks(doc.Database)
         doc.Editor.Answers.Enqueue(New Point3d(5, 5, 0))
@@ -191,7 +191,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J23_PurgeAndZeroLengthCurves()
+    Public Sub DrawingCleanup_PurgeAndZeroLengthCurves()
         Dim doc As Document = NewDrawing()
         Dim db As Database = doc.Database
         Dim idUsed As ObjectId = AddRecord(db.LayerTableId, New LayerTableRecord With {.Name = "USED"})
@@ -239,7 +239,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J24_DictionaryData()
+    Public Sub DictionaryData_SaveAndLoad()
         Dim db As Database = NewDrawing().Database
         Using data As New DictionaryData("WALLS")
             data.Add("color", "red")
@@ -263,7 +263,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J25_Zoom()
+    Public Sub Zoom_ExtentsAndBoundaries()
         Dim doc As Document = NewDrawing()
         Draw(doc.Database, New Line(Point3d.Origin, New Point3d(10, 4, 0)))
         Dim view As Func(Of String) = Function()
@@ -286,7 +286,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J26_Utils()
+    Public Sub Utils_RegisterAppAndVersion()
         Dim doc As Document = NewDrawing()
         Utils.RegisterApp("RENVAVO_A")
         Assert.True(Utils.RegisterApp("RENVAVO_B", doc))
@@ -299,12 +299,12 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J27_Accore()
+    Public Sub Utils_EnvironmentAndCommands()
         Dim doc As Document = NewDrawing()
         Dim sLog As String = Path.GetTempFileName()
         Utils.SetEnvironmentVariable("ACCORE_POSTCOMMAND_LOG", sLog)
-        Utils.SetEnvironmentVariable("RenvaVoJob", "27")
-        Assert.Equal("27", Utils.GetEnvironmentVariable("RENVAVOJOB"))
+        Utils.SetEnvironmentVariable("RenvaVoTest", "27")
+        Assert.Equal("27", Utils.GetEnvironmentVariable("RENVAVOTEST"))
         Utils.SetEnvironmentVariable("product", "AutoCAD")
         Utils.SetEnvironmentVariable("acadver", "19.1")
         Assert.False(Utils.ValidAutoCADRelease())
@@ -340,7 +340,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J28_Settings()
+    Public Sub Settings_LoadAndRegistry()
         Dim db As Database = NewDrawing().Database
         Settings.Load()
         Assert.Equal("RenvaVoMenu.xml", Settings.MenuPath)
@@ -368,7 +368,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J29_INI()
+    Public Sub INI_ReadAndWrite()
         Dim ini As New INI()
         Assert.Equal("Support", ini.SupportFiles)
         Assert.Equal("Color", ini.GetPath("General", "ColorBookPath"))
@@ -384,7 +384,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J30_HiddenMessage()
+    Public Sub HiddenMessage_SaveAndReread()
         Dim sFile As String = UseHiddenMessagesFile()
         Dim msg As New HiddenMessage("insert")
         Assert.Equal("Insert block", msg.Title)
@@ -400,7 +400,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J31_TrayWindow()
+    Public Sub TrayWindow_ShowAndClose()
         TrayWindow.Show()
         Assert.Equal("STAGbuilder: STAGbuilder update check is running in the background",
                      Autodesk.AutoCAD.Windows.TrayItemBubbleWindow.ShownLog.Last())
@@ -410,7 +410,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J32_XLayerData()
+    Public Sub XLayerData_Read()
         Dim doc As Document = NewDrawing()
         Dim idLayer As ObjectId = AddRecord(doc.Database.LayerTableId, New LayerTableRecord With {.Name = "xref|NL-21-Wall", .Description = "Wall-A"})
         Dim data As New XLayerData(doc, Open(Of LayerTableRecord)(idLayer)) With {.LayerCode = "A-21-Wall"}
@@ -420,7 +420,7 @@ Public Class PelneNoTests
     End Sub
 
     <Fact>
-    Public Sub J33_Licence()
+    Public Sub Licence_FilePathAndValidity()
         Dim lic As New Licence("7.4.3.1", "")
         Assert.EndsWith("STAGbuilder.", lic.LicFilePath)
         Assert.EndsWith("STAGbuilderLic.", New Licence("7.4.3.1", "8").LicFilePath)

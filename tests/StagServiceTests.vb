@@ -3,7 +3,7 @@ Imports System.Net.Sockets
 Imports System.Threading
 Imports RenvaVo.Components.StagService
 
-''' <summary>J34: StagLogin against the service stand-in (stubs/StagLoginService) on a free loopback port.</summary>
+''' <summary>StagLogin against the service stand-in (stubs/StagLoginService) on a free loopback port.</summary>
 Public Class StagServiceTests
     Implements IDisposable
 
