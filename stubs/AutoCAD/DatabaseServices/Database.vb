@@ -232,12 +232,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>The live entities of the live block records, definitions included.</summary>
         Friend Function AllEntities() As IEnumerable(Of Entity)
-            Return DirectCast(blocks, BlockTable).LiveRecords().SelectMany(Function(record) DirectCast(record, BlockTableRecord).LiveEntities())
+            Return blocks.LiveRecords().SelectMany(Function(record) DirectCast(record, BlockTableRecord).LiveEntities())
         End Function
 
         ''' <summary>The live entities of model space and paper space (what a select-all finds).</summary>
         Friend Function LayoutEntityIds() As ObjectId()
-            Return DirectCast(blocks, BlockTable).LiveRecords().Where(Function(record) DirectCast(record, BlockTableRecord).IsLayout).
+            Return blocks.LiveRecords().Where(Function(record) DirectCast(record, BlockTableRecord).IsLayout).
                 SelectMany(Function(record) DirectCast(record, BlockTableRecord).LiveEntities()).Select(Function(item) item.ObjectId).ToArray()
         End Function
 

@@ -11,9 +11,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Function StartTransaction() As Transaction
-            Dim started As New Transaction(Me)
-            Me.started.Add(started)
-            Return started
+            Dim transaction As New Transaction(Me)
+            started.Add(transaction)
+            Return transaction
         End Function
 
         ''' <summary>The innermost running transaction, Nothing when none runs.</summary>
