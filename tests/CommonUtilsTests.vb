@@ -17,7 +17,7 @@ Public Class CommonUtilsTests
                 tmr.Stop()
                 Dim cboName As ComboBox = frm.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
                 If sFileName IsNot Nothing Then cboName.Text = sFileName
-                CType(frm.AcceptButton, Button).PerformClick()
+                frm.AcceptButton.PerformClick()
             End Sub
         tmr.Start()
     End Sub
