@@ -10,7 +10,7 @@ Public Class Conversion
 
     Public Shared Function StrToDbl(ByVal sValue As String) As Double
         ' Text that cannot be read gives 0.
-        Return CDbl(StrToDbl(sValue, 0))
+        Return StrToDbl(sValue, 0)
     End Function
 
     Public Shared Function StrToDbl(ByVal sValue As String, ByVal dError As Double) As Double

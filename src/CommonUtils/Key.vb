@@ -72,7 +72,7 @@ Namespace CommonUtils
 
         ' Codes no multi layer, no ANV etc
         Public Overrides Function ToString() As String
-            Return CStr(Encryption.Encrypt("[" & msCode & "][" & CStr(mlID) & "][" & msDatabase & "]"))
+            Return Encryption.Encrypt("[" & msCode & "][" & CStr(mlID) & "][" & msDatabase & "]")
         End Function
 
         Public Sub Clear()

@@ -83,7 +83,7 @@ Namespace CommonUtils
 
             ' Parameters passed
             Me.BeginLoadData()
-            nCount = CLng(daAdapter.Fill(CType(Me, DataTable)))
+            nCount = CLng(daAdapter.Fill(Me))
 
             If sKeys.Length > 0 AndAlso Len(sKeys(0)) > 0 Then
                 ' If a key is passed, set it up
@@ -184,7 +184,7 @@ Namespace CommonUtils
                 If Me.Columns.Count > 0 Then
                     ' Copy any changes back to the database
                     If Me.GetChanges IsNot Nothing Then
-                        nCopyCount = daAdapter.Update(CType(Me, DataTable))
+                        nCopyCount = daAdapter.Update(Me)
                         Me.AcceptChanges()
                     End If
                 End If
