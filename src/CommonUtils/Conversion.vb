@@ -15,12 +15,12 @@ Public Class Conversion
 
     Public Shared Function StrToDbl(ByVal sValue As String, ByVal dError As Double) As Double
         Dim ipos As Integer
-        Dim sstr As String
-        Dim sKey As String = ""
+        Dim sNumber As String
+        Dim sCultureSeparator As String = ""
         Dim ch As Char
 
         ipos = 0
-        sstr = ""
+        sNumber = ""
         Do While (ipos < Len(sValue))
             ipos = ipos + 1
             ch = Mid(sValue, ipos, 1)
@@ -31,58 +31,58 @@ Public Class Conversion
                  Or (ch = "5") Or (ch = "6") Or (ch = "7") Or (ch = "8") Or (ch = "9") _
                  Or (ch = "+") Or (ch = "-") _
                  Or (ch = ",") Or (ch = ".")) Then
-                sstr = sstr & ch
+                sNumber = sNumber & ch
             End If
         Loop
 
         Try
-            sKey = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+            sCultureSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             ' Both marks become the culture separator, so "12,5 mm" and "12.5" both give 12.5.
             ' Text holding both a group and a decimal mark, such as "1,234.5", then has two
             ' separators and returns dError.
-            sstr = Replace(sstr, ".", sKey)
-            sstr = Replace(sstr, ",", sKey)
+            sNumber = Replace(sNumber, ".", sCultureSeparator)
+            sNumber = Replace(sNumber, ",", sCultureSeparator)
             ' Text without digits or marks leaves no text (Replace gives Nothing), which fails to
             ' parse and returns dError.
-            Return Double.Parse(sstr)
+            Return Double.Parse(sNumber)
         Catch
             Return dError
         End Try
     End Function
 
     Public Shared Function DblToStr(ByVal dValue As Double, ByVal nDecimals As Integer) As String
-        Dim str As String
-        Dim sKey As String
+        Dim sText As String
+        Dim sCultureSeparator As String
 
-        str = dValue.ToString("F" & Convert.ToString(nDecimals))
-        sKey = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        sText = dValue.ToString("F" & Convert.ToString(nDecimals))
+        sCultureSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
         ' The "F" format adds no group separators, so only the decimal mark needs replacing. The
         ' result always uses ".", e.g. 3.14159 with 2 decimals gives "3.14".
-        If sKey <> "." Then
-            str = Replace(str, sKey, ".")
+        If sCultureSeparator <> "." Then
+            sText = Replace(sText, sCultureSeparator, ".")
         End If
-        Return str
+        Return sText
     End Function
 
     Public Shared Function DblToStr(ByVal dValue As Double, ByVal sDecimalPoint As String, ByVal nDecimals As Integer) As String
-        Dim str As String
-        Dim sKey As String
+        Dim sText As String
+        Dim sCultureSeparator As String
 
-        str = dValue.ToString("F" & Convert.ToString(nDecimals))
-        sKey = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
-        If sKey <> sDecimalPoint Then
-            str = Replace(str, sKey, sDecimalPoint)
+        sText = dValue.ToString("F" & Convert.ToString(nDecimals))
+        sCultureSeparator = CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+        If sCultureSeparator <> sDecimalPoint Then
+            sText = Replace(sText, sCultureSeparator, sDecimalPoint)
         End If
-        Return str
+        Return sText
     End Function
 
     Public Shared Function StrToLong(ByVal sValue As String, ByVal nError As Long) As Long
         Dim ipos As Integer
-        Dim sstr As String
+        Dim sNumber As String
         Dim ch As Char
 
         ipos = 0
-        sstr = ""
+        sNumber = ""
         Do While (ipos < Len(sValue))
             ipos = ipos + 1
             ch = Mid(sValue, ipos, 1)
@@ -90,7 +90,7 @@ Public Class Conversion
                 ((Val(ch) <> 0) Or (ch = "0") Or (ch = "1") Or (ch = "2") Or (ch = "3") Or (ch = "4") _
                  Or (ch = "5") Or (ch = "6") Or (ch = "7") Or (ch = "8") Or (ch = "9") _
                  Or (ch = "+") Or (ch = "-")) Then
-                sstr = sstr & ch
+                sNumber = sNumber & ch
             Else
                 ' Unlike StrToDbl, the scan stops at the first other character. So "12.7" gives 12
                 ' (truncated, not rounded), and a leading space or letter yields nError.
@@ -99,7 +99,7 @@ Public Class Conversion
         Loop
 
         Try
-            Return Convert.ToInt64(sstr)
+            Return Convert.ToInt64(sNumber)
         Catch
             Return nError
         End Try

@@ -12,7 +12,7 @@ Namespace CommonUtils
         '----------------------------------------------------------------------------------------------------------
         ' Local variables for class components
         Private daAdapter As OleDbDataAdapter
-        Private dbfDatabase As OleDbCommandBuilder
+        Private cbCommandBuilder As OleDbCommandBuilder
         Private sTableName As String
         Private bDispose As Boolean
 
@@ -120,7 +120,7 @@ Namespace CommonUtils
 
             ' To capture Insert rows, updates, etc, and produce update statements, we can
             ' use the CommandBuilder
-            dbfDatabase = New OleDbCommandBuilder(daAdapter)
+            cbCommandBuilder = New OleDbCommandBuilder(daAdapter)
 
             ' Now add this to our data set.
             dsDataSet = New DataSet
@@ -205,7 +205,7 @@ Namespace CommonUtils
         Public Shadows Sub Dispose()
 
             bDispose = True
-            dbfDatabase.Dispose()
+            cbCommandBuilder.Dispose()
             daAdapter.Dispose()
             MyBase.Dispose()
 
