@@ -38,20 +38,20 @@ Public Class ExcelData
 
         Try
 
-            Dim CellItemType As New DataColumn
-            Dim obj As Object
+            Dim dcIsCellImage As New DataColumn
+            Dim oRowValues As Object
             ' en-US reads "." as the decimal point and "," as a group separator, whatever the
             ' machine's regional settings.
             Dim oCulture As New System.Globalization.CultureInfo("en-US") 'You should locate the correct LOCALE code
 
-            With CellItemType
+            With dcIsCellImage
                 .DataType = System.Type.GetType("System.Int32")
                 .AllowDBNull = True
                 .ColumnName = "IsCellImage"
                 .ReadOnly = False
                 .Unique = False
             End With
-            m_Data.Columns.Add(CellItemType)
+            m_Data.Columns.Add(dcIsCellImage)
 
             ' GetObject binds to the workbook through COM and opens it in Excel when it is not
             ' already open. Nothing in Load closes it or releases the COM objects.
@@ -81,20 +81,17 @@ Public Class ExcelData
             ' reads sheet row 2.
             For r = nHeaderLines To NumberOfRows - 1
 
-                obj = sheet.Rows(r + 1).Value
+                oRowValues = sheet.Rows(r + 1).Value
                 Dim currRow As DataRow = m_Data.NewRow()
-                Dim SumObj(1) As Object
-                Dim arrObj(,) As Object
-                Dim arrList As New List(Of Object())
+                Dim arrRowValues(,) As Object
 
-                arrObj = obj
+                arrRowValues = oRowValues
 
                 For c = 1 To NumberOfColumns
 
                     Dim objCSVRow(c) As Object
 
-                    objCSVRow(c - 1) = IsNull(arrObj(1, c))
-                    SumObj = arrList.ToArray
+                    objCSVRow(c - 1) = DBNullToNothing(arrRowValues(1, c))
 
                     If Not objCSVRow(c - 1) Is Nothing Then
 
@@ -141,18 +138,18 @@ Public Class ExcelData
 
         Try
 
-            Dim CellItemType As New DataColumn
-            Dim obj As Object
+            Dim dcIsCellImage As New DataColumn
+            Dim oRowValues As Object
             Dim oCulture As New System.Globalization.CultureInfo("en-US") 'You should locate the correct LOCALE code
 
-            With CellItemType
+            With dcIsCellImage
                 .DataType = System.Type.GetType("System.Int32")
                 .AllowDBNull = True
                 .ColumnName = "IsCellImage"
                 .ReadOnly = False
                 .Unique = False
             End With
-            m_Data.Columns.Add(CellItemType)
+            m_Data.Columns.Add(dcIsCellImage)
 
             Dim book As ExcelApp.Excel.Workbook = CType(GetObject(sExcelPath), ExcelApp.Excel.Workbook)
             Dim sheet As ExcelApp.Excel.Worksheet = book.Worksheets(book.ActiveSheet.Name)
@@ -176,20 +173,17 @@ Public Class ExcelData
 
             For r = Math.Max(nHeaderLines, nStartRow - 1) To NumberOfRows - 1
 
-                obj = sheet.Rows(r + 1).Value
+                oRowValues = sheet.Rows(r + 1).Value
                 Dim currRow As DataRow = m_Data.NewRow()
-                Dim SumObj(1) As Object
-                Dim arrObj(,) As Object
-                Dim arrList As New List(Of Object())
+                Dim arrRowValues(,) As Object
 
-                arrObj = obj
+                arrRowValues = oRowValues
 
                 For c = 1 To NumberOfColumns
 
                     Dim objCSVRow(c) As Object
 
-                    objCSVRow(c - 1) = IsNull(arrObj(1, c))
-                    SumObj = arrList.ToArray
+                    objCSVRow(c - 1) = DBNullToNothing(arrRowValues(1, c))
 
                     If Not objCSVRow(c - 1) Is Nothing Then
 
@@ -229,11 +223,11 @@ Public Class ExcelData
     ''' Maps DBNull to Nothing so empty cells fail the Is Nothing check. Any other value is returned
     ''' as a String.
     ''' </summary>
-    Private Function IsNull(ByVal obj As Object) As String
-        If obj Is System.DBNull.Value Then
+    Private Function DBNullToNothing(ByVal oValue As Object) As String
+        If oValue Is System.DBNull.Value Then
             Return Nothing
         Else
-            Return obj
+            Return oValue
         End If
 
     End Function
