@@ -246,7 +246,6 @@ Namespace CommonUtils.WebUtils
         ' Splits on line feed only, so CRLF records keep their carriage return and a trailing
         ' newline leaves an empty last record: "a\r\nb\r\n" gives "a\r", "b\r" and "".
         Dim dataRecords As String() = datastring.Split(CChar(Microsoft.VisualBasic.vbLf))
-        Dim FileListStyle As FileListStyle = GuessFileListStyle(dataRecords)
         Dim _list As New List(Of FileStruct)()
 
         For Each data As String In dataRecords
