@@ -198,9 +198,7 @@ Namespace PelneNo
 
             Dim foundRegisterdApplications As New List(Of String)()
             Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                ' An OpenMode of 0 is ForRead and 1 is ForWrite. The bare numbers are used this
-                ' way throughout the class.
-                Dim regAppTable As acDbServ.RegAppTable = TryCast(tr.GetObject(acDatabase.RegAppTableId, 0), acDbServ.RegAppTable)
+                Dim regAppTable As acDbServ.RegAppTable = TryCast(tr.GetObject(acDatabase.RegAppTableId, acDbServ.OpenMode.ForRead), acDbServ.RegAppTable)
 
                 toDeleteRegAppId = Nothing
                 For Each regAppId As acDbServ.ObjectId In regAppTable
@@ -209,7 +207,7 @@ Namespace PelneNo
                         Continue For
                     End If
 
-                    Dim regAppRecord As acDbServ.RegAppTableRecord = TryCast(tr.GetObject(regAppId, 0), acDbServ.RegAppTableRecord)
+                    Dim regAppRecord As acDbServ.RegAppTableRecord = TryCast(tr.GetObject(regAppId, acDbServ.OpenMode.ForRead), acDbServ.RegAppTableRecord)
 
                     ' som applicationnames have Byte.Zero so a sqlcommand.Parameter chokes
                     If regAppRecord.Name.IndexOf(vbNullChar) > -1 OrElse regAppRecord.Name.IndexOf(Chr(0)) > -1 Then
@@ -242,7 +240,7 @@ Namespace PelneNo
                                 End If
 
                                 For Each tv As acDbServ.TypedValue In buffer
-                                    If tv.TypeCode <> 1001 Then
+                                    If tv.TypeCode <> acDbServ.DxfCode.ExtendedDataRegAppName Then
                                         Continue For
                                     End If
 
@@ -299,8 +297,8 @@ Namespace PelneNo
             If toDeleteRegAppId <> Nothing Then
                 Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     ' The table comes from the database that owns the record.
-                    Dim regAppTable As acDbServ.RegAppTable = DirectCast(tr.GetObject(toDeleteRegAppId.Database.RegAppTableId, 0), acDbServ.RegAppTable)
-                    Dim regAppTableRecord As acDbServ.RegAppTableRecord = DirectCast(tr.GetObject(toDeleteRegAppId, 1, False), acDbServ.RegAppTableRecord)
+                    Dim regAppTable As acDbServ.RegAppTable = DirectCast(tr.GetObject(toDeleteRegAppId.Database.RegAppTableId, acDbServ.OpenMode.ForRead), acDbServ.RegAppTable)
+                    Dim regAppTableRecord As acDbServ.RegAppTableRecord = DirectCast(tr.GetObject(toDeleteRegAppId, acDbServ.OpenMode.ForWrite, False), acDbServ.RegAppTableRecord)
                     If toDeleteEntity IsNot Nothing Then
                         ' we detected a invalid name earlier and need to erase that entity
                         toDeleteEntity.Erase()
@@ -344,12 +342,12 @@ Namespace PelneNo
 
             If acDatabase.BlockTableId.IsValid Then
                 Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim blockTable As acDbServ.BlockTable = DirectCast(tr.GetObject(acDatabase.BlockTableId, 0, False), acDbServ.BlockTable)
+                    Dim blockTable As acDbServ.BlockTable = DirectCast(tr.GetObject(acDatabase.BlockTableId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTable)
                     For Each blockId As acDbServ.ObjectId In blockTable
                         If Not blockId.IsValid OrElse blockId.IsErased OrElse blockId.IsEffectivelyErased Then
                             Continue For
                         End If
-                        Dim blockTableRecord As acDbServ.BlockTableRecord = DirectCast(tr.GetObject(blockId, 0, False), acDbServ.BlockTableRecord)
+                        Dim blockTableRecord As acDbServ.BlockTableRecord = DirectCast(tr.GetObject(blockId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTableRecord)
                         ' Model space and paper space layouts are block records too. They are
                         ' never purged here.
                         If blockTableRecord.IsLayout Then
@@ -395,10 +393,10 @@ Namespace PelneNo
                     For Each blockId As acDbServ.ObjectId In foundBlocks
                         blockTable = Nothing
                         If blockId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.BlockTable)).Name Then
-                            blockTable = DirectCast(blockId.GetObject(1, False), acDbServ.BlockTable)
+                            blockTable = DirectCast(blockId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTable)
                             blockTable.Erase()
                         ElseIf blockId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.BlockTableRecord)).Name Then
-                            Dim block As acDbServ.BlockTableRecord = TryCast(blockId.GetObject(1, False), acDbServ.BlockTableRecord)
+                            Dim block As acDbServ.BlockTableRecord = TryCast(blockId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTableRecord)
                             If block IsNot Nothing Then
                                 block.Erase()
                             End If
@@ -446,7 +444,7 @@ Namespace PelneNo
                 ' Leaving this Using through Continue For disposes the read-only transaction
                 ' without a commit, which only drops the read.
                 Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim layerTableRecord As acDbServ.LayerTableRecord = DirectCast(tr.GetObject(layerId, 0, False), acDbServ.LayerTableRecord)
+                    Dim layerTableRecord As acDbServ.LayerTableRecord = DirectCast(tr.GetObject(layerId, acDbServ.OpenMode.ForRead, False), acDbServ.LayerTableRecord)
 
                     If layerId = acDatabase.Clayer Then
 
@@ -490,10 +488,10 @@ Namespace PelneNo
 
             If foundLayers.Count > 0 Then
                 Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim layerTable As acDbServ.LayerTable = DirectCast(tr.GetObject(acDatabase.LayerTableId, 0, False), acDbServ.LayerTable)
+                    Dim layerTable As acDbServ.LayerTable = DirectCast(tr.GetObject(acDatabase.LayerTableId, acDbServ.OpenMode.ForRead, False), acDbServ.LayerTable)
                     layerTable.UpgradeOpen()
                     For Each layerId As acDbServ.ObjectId In foundLayers
-                        Dim layerTableRecord As acDbServ.LayerTableRecord = DirectCast(tr.GetObject(layerId, 0, True), acDbServ.LayerTableRecord)
+                        Dim layerTableRecord As acDbServ.LayerTableRecord = DirectCast(tr.GetObject(layerId, acDbServ.OpenMode.ForRead, True), acDbServ.LayerTableRecord)
                         ' PurgeSingleLayer starts its own nested transaction and checks usage
                         ' again before erasing.
                         PurgeSingleLayer(acDatabase, layerId)
@@ -511,8 +509,8 @@ Namespace PelneNo
             Static nCalls As Integer
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Dim pLayerTableRecord As acDbServ.LayerTableRecord = DirectCast(acTrans.GetObject(layerID, 1, False, False), acDbServ.LayerTableRecord)
-                Dim pTestTableRecord As acDbServ.LayerTableRecord = DirectCast(acTrans.GetObject(layerID, 1, False, False), acDbServ.LayerTableRecord)
+                Dim pLayerTableRecord As acDbServ.LayerTableRecord = DirectCast(acTrans.GetObject(layerID, acDbServ.OpenMode.ForWrite, False, False), acDbServ.LayerTableRecord)
+                Dim pTestTableRecord As acDbServ.LayerTableRecord = DirectCast(acTrans.GetObject(layerID, acDbServ.OpenMode.ForWrite, False, False), acDbServ.LayerTableRecord)
 
                 If pLayerTableRecord IsNot Nothing Then
                     Dim layerEntCount As Integer = 0
@@ -572,7 +570,7 @@ Namespace PelneNo
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 For Each objId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.LinetypeTableRecord)))
-                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.LinetypeTableRecord)
+                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.LinetypeTableRecord)
 
                     ' These three names are kept by exact, case-sensitive match, and linetypes still
                     ' referenced are kept too.
@@ -586,10 +584,10 @@ Namespace PelneNo
 
             For Each objId As acDbServ.LinetypeTableRecord In foundLinetypes
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim pLinetypeTable As acDbServ.LinetypeTable = TryCast(acTrans.GetObject(acDatabase.LinetypeTableId, 1, False), acDbServ.LinetypeTable)
+                    Dim pLinetypeTable As acDbServ.LinetypeTable = TryCast(acTrans.GetObject(acDatabase.LinetypeTableId, acDbServ.OpenMode.ForWrite, False), acDbServ.LinetypeTable)
                     ' Only the Id of the stored wrapper is read. The record is reopened ForWrite
                     ' in this transaction.
-                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId.Id, 1, False), acDbServ.LinetypeTableRecord)
+                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId.Id, acDbServ.OpenMode.ForWrite, False), acDbServ.LinetypeTableRecord)
 
                     Try
                         pLinetypeTableRecord.Erase(True)
@@ -616,7 +614,7 @@ Namespace PelneNo
                     If objId = acDatabase.Dimstyle Then
                         Continue For
                     End If
-                    Dim pDimStyleTableRecord As acDbServ.DimStyleTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.DimStyleTableRecord)
+                    Dim pDimStyleTableRecord As acDbServ.DimStyleTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.DimStyleTableRecord)
                     If pDimStyleTableRecord.ReferenceCount <= 0 Then
                         foundDimstyles.Add(pDimStyleTableRecord.Id)
                     End If
@@ -626,8 +624,8 @@ Namespace PelneNo
 
             For Each objId As acDbServ.ObjectId In foundDimstyles
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim pDimStyleTable As acDbServ.DimStyleTable = TryCast(acTrans.GetObject(acDatabase.DimStyleTableId, 1, False), acDbServ.DimStyleTable)
-                    Dim pDimStyleTableRecord As acDbServ.DimStyleTableRecord = TryCast(acTrans.GetObject(objId, 1, False), acDbServ.DimStyleTableRecord)
+                    Dim pDimStyleTable As acDbServ.DimStyleTable = TryCast(acTrans.GetObject(acDatabase.DimStyleTableId, acDbServ.OpenMode.ForWrite, False), acDbServ.DimStyleTable)
+                    Dim pDimStyleTableRecord As acDbServ.DimStyleTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.DimStyleTableRecord)
 
                     Try
                         pDimStyleTableRecord.Erase(True)
@@ -645,7 +643,7 @@ Namespace PelneNo
             Dim foundLineStyle As New List(Of acDbServ.ObjectId)()
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Using lineStylesDict As acDbServ.DBDictionary = TryCast(acTrans.GetObject(acDatabase.DgnLineStyleDictionaryId, 0, False), acDbServ.DBDictionary)
+                Using lineStylesDict As acDbServ.DBDictionary = TryCast(acTrans.GetObject(acDatabase.DgnLineStyleDictionaryId, acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                     ' Do not purge if no DgnLineStyles exist
                     If lineStylesDict.Count = 0 Then
                         ' Returning inside the Using blocks disposes the dictionary wrapper and
@@ -654,14 +652,14 @@ Namespace PelneNo
                     End If
 
                     For Each entry As acDbServ.DBDictionaryEntry In lineStylesDict
-                        Dim xRec As acDbServ.Xrecord = TryCast(acTrans.GetObject(entry.Value, 0, False), acDbServ.Xrecord)
+                        Dim xRec As acDbServ.Xrecord = TryCast(acTrans.GetObject(entry.Value, acDbServ.OpenMode.ForRead, False), acDbServ.Xrecord)
                         Dim rb As acDbServ.ResultBuffer = xRec.Data
                         ' Expects at least three typed values, with an ObjectId in the third. A
                         ' shorter buffer throws IndexOutOfRangeException.
                         Dim styleId As acDbServ.ObjectId = rb.AsArray()(2).Value
 
                         ' Check the entities' lineStyleIds is this style
-                        Dim style As acDbServ.LinetypeTableRecord = DirectCast(styleId.GetObject(0, False), acDbServ.LinetypeTableRecord)
+                        Dim style As acDbServ.LinetypeTableRecord = DirectCast(styleId.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.LinetypeTableRecord)
 
                         If style IsNot Nothing Then
                             foundLineStyle.Add(style.Id)
@@ -678,7 +676,7 @@ Namespace PelneNo
             Dim foundMaterial As New List(Of acDbServ.ObjectId)()
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 For Each objId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.Material)))
-                    Dim pMaterial As acDbServ.Material = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Material)
+                    Dim pMaterial As acDbServ.Material = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Material)
                     If pMaterial.ReferenceCount <= 0 Then
                         foundMaterial.Add(pMaterial.Id)
                     End If
@@ -690,7 +688,7 @@ Namespace PelneNo
             For Each materialId As acDbServ.ObjectId In foundMaterial
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     Try
-                        Dim pMaterial As acDbServ.Material = TryCast(acTrans.GetObject(materialId, 1, False), acDbServ.Material)
+                        Dim pMaterial As acDbServ.Material = TryCast(acTrans.GetObject(materialId, acDbServ.OpenMode.ForWrite, False), acDbServ.Material)
                         pMaterial.Erase()
                         acTrans.Commit()
                     Catch
@@ -707,13 +705,13 @@ Namespace PelneNo
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 For Each mlObjId As acDbServ.ObjectId In GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.DBDictionary)))
                     ' GetObject on the id opens through the top transaction, acTrans.
-                    Dim mlDict As acDbServ.DBDictionary = DirectCast(mlObjId.GetObject(0, False), acDbServ.DBDictionary)
+                    Dim mlDict As acDbServ.DBDictionary = DirectCast(mlObjId.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                     Try
                         ' DirectCast throws on the first entry that is not an MLeaderStyle. The
                         ' Catch then ends the scan of that dictionary, but ids added before it
                         ' stay in the list.
                         For Each entry As acDbServ.DBDictionaryEntry In mlDict
-                            Dim pObj As acDbServ.MLeaderStyle = DirectCast(entry.Value.GetObject(0, False), acDbServ.MLeaderStyle)
+                            Dim pObj As acDbServ.MLeaderStyle = DirectCast(entry.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.MLeaderStyle)
                             ' The current style and styles still referenced are never queued.
                             If pObj.Id <> acDatabase.MLeaderstyle AndAlso pObj.ReferenceCount <= 0 Then
                                 foundMultiLeaderStyle.Add(pObj.Id)
@@ -729,7 +727,7 @@ Namespace PelneNo
             For Each objId As acDbServ.ObjectId In foundMultiLeaderStyle
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     Try
-                        Dim pMultiLeaderStyle As acDbServ.MLeaderStyle = DirectCast(acTrans.GetObject(objId, 1, False), acDbServ.MLeaderStyle)
+                        Dim pMultiLeaderStyle As acDbServ.MLeaderStyle = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.MLeaderStyle)
                         pMultiLeaderStyle.Erase(True)
                         acTrans.Commit()
                     Catch
@@ -744,10 +742,10 @@ Namespace PelneNo
 
             Dim foundMlineStyles As New List(Of acDbServ.ObjectId)()
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                For Each entry As acDbServ.DBDictionaryEntry In DirectCast(acDatabase.MLStyleDictionaryId.GetObject(0, False), acDbServ.DBDictionary)
+                For Each entry As acDbServ.DBDictionaryEntry In DirectCast(acDatabase.MLStyleDictionaryId.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                     ' The cast acts as a type check. An entry that is not an MlineStyle throws out
                     ' of the method before anything is erased.
-                    Dim mlStyle As acDbServ.MlineStyle = DirectCast(entry.Value.GetObject(0, False), acDbServ.MlineStyle)
+                    Dim mlStyle As acDbServ.MlineStyle = DirectCast(entry.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.MlineStyle)
                     ' The current style and styles still referenced are never queued.
                     If entry.Value <> acDatabase.CmlstyleID AndAlso mlStyle.ReferenceCount <= 0 Then
                         foundMlineStyles.Add(entry.Value)
@@ -759,7 +757,7 @@ Namespace PelneNo
             Dim pMLineStyle As acDbServ.MlineStyle
             For Each objId As acDbServ.ObjectId In foundMlineStyles
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    pMLineStyle = DirectCast(acTrans.GetObject(objId, 1, False), acDbServ.MlineStyle)
+                    pMLineStyle = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.MlineStyle)
                     Try
                         pMLineStyle.Erase(True)
                         acTrans.Commit()
@@ -776,9 +774,9 @@ Namespace PelneNo
             Dim foundStyles As New List(Of acDbServ.ObjectId)()
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Dim tableStyleDict As acDbServ.DBDictionary = TryCast(acTrans.GetObject(acDatabase.TableStyleDictionaryId, 0, False), acDbServ.DBDictionary)
+                Dim tableStyleDict As acDbServ.DBDictionary = TryCast(acTrans.GetObject(acDatabase.TableStyleDictionaryId, acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                 For Each entry As acDbServ.DBDictionaryEntry In tableStyleDict
-                    Dim tableStyle As acDbServ.TableStyle = TryCast(acTrans.GetObject(entry.Value, 0, False), acDbServ.TableStyle)
+                    Dim tableStyle As acDbServ.TableStyle = TryCast(acTrans.GetObject(entry.Value, acDbServ.OpenMode.ForRead, False), acDbServ.TableStyle)
                     ' The current style and styles still referenced are never queued.
                     If tableStyle.Id <> acDatabase.Tablestyle AndAlso tableStyle.ReferenceCount <= 0 Then
                         foundStyles.Add(tableStyle.Id)
@@ -790,7 +788,7 @@ Namespace PelneNo
             For Each objId As acDbServ.ObjectId In foundStyles
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     Try
-                        Dim tableStyle As acDbServ.TableStyle = TryCast(acTrans.GetObject(objId, 1, False), acDbServ.TableStyle)
+                        Dim tableStyle As acDbServ.TableStyle = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.TableStyle)
                         tableStyle.Erase()
                         acTrans.Commit()
 
@@ -812,7 +810,7 @@ Namespace PelneNo
                     If objId = acDatabase.Textstyle Then
                         Continue For
                     End If
-                    Dim pTextStyle As acDbServ.TextStyleTableRecord = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.TextStyleTableRecord)
+                    Dim pTextStyle As acDbServ.TextStyleTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.TextStyleTableRecord)
                     If pTextStyle.ReferenceCount <= 0 Then
                         foundTextStyles.Add(pTextStyle.Id)
                     End If
@@ -826,8 +824,8 @@ Namespace PelneNo
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     pTextStyleTable = Nothing
                     pTextStyleTableRecord = Nothing
-                    pTextStyleTableRecord = TryCast(acTrans.GetObject(objId, 1, False), acDbServ.TextStyleTableRecord)
-                    pTextStyleTable = TryCast(acTrans.GetObject(acDatabase.TextStyleTableId, 1, False), acDbServ.TextStyleTable)
+                    pTextStyleTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.TextStyleTableRecord)
+                    pTextStyleTable = TryCast(acTrans.GetObject(acDatabase.TextStyleTableId, acDbServ.OpenMode.ForWrite, False), acDbServ.TextStyleTable)
                     Try
                         pTextStyleTableRecord.Erase(True)
                         acTrans.Commit()
@@ -853,12 +851,12 @@ Namespace PelneNo
             Dim foundGroups As New List(Of acDbServ.ObjectId)()
 
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Dim groupDict As acDbServ.DBDictionary = DirectCast(acDatabase.GroupDictionaryId.GetObject(0, False), acDbServ.DBDictionary)
+                Dim groupDict As acDbServ.DBDictionary = DirectCast(acDatabase.GroupDictionaryId.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
 
                 If groupDict IsNot Nothing Then
                     For Each dictionaryEntry As acDbServ.DBDictionaryEntry In groupDict
                         ' Opened with openErased True. Only groups with no entities are queued.
-                        Dim group As acDbServ.Group = DirectCast(dictionaryEntry.Value.GetObject(0, True), acDbServ.Group)
+                        Dim group As acDbServ.Group = DirectCast(dictionaryEntry.Value.GetObject(acDbServ.OpenMode.ForRead, True), acDbServ.Group)
 
                         If group IsNot Nothing AndAlso group.NumEntities = 0 Then
                             foundGroups.Add(group.Id)
@@ -875,7 +873,7 @@ Namespace PelneNo
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     Dim group As acDbServ.Group
                     For Each objId As acDbServ.ObjectId In foundGroups
-                        group = DirectCast(acTrans.GetObject(objId, 1, False), acDbServ.Group)
+                        group = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.Group)
                         group.Erase()
                     Next
                     acTrans.Commit()
@@ -935,14 +933,14 @@ Namespace PelneNo
 
         Private Shared Sub PurgePageSetups(ByRef acDatabase As acDbServ.Database)
             Using lt As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Using pd As acDbServ.DBDictionary = TryCast(lt.GetObject(acDatabase.PlotSettingsDictionaryId, 0, False), acDbServ.DBDictionary)
+                Using pd As acDbServ.DBDictionary = TryCast(lt.GetObject(acDatabase.PlotSettingsDictionaryId, acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                     ' Do not purge if no Page Setup record exists
                     If pd Is Nothing Then
                         Return
                     End If
 
                     For Each de As acDbServ.DBDictionaryEntry In pd
-                        Dim ps As acDbServ.PlotSettings = DirectCast(de.Value.GetObject(0, False), acDbServ.PlotSettings)
+                        Dim ps As acDbServ.PlotSettings = DirectCast(de.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.PlotSettings)
                     Next
                 End Using
 
@@ -958,13 +956,13 @@ Namespace PelneNo
             Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 Dim foundXrefs As New List(Of acDbServ.ObjectId)()
 
-                Dim blockTable As acDbServ.BlockTable = DirectCast(tr.GetObject(acDatabase.BlockTableId, 0, False), acDbServ.BlockTable)
+                Dim blockTable As acDbServ.BlockTable = DirectCast(tr.GetObject(acDatabase.BlockTableId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTable)
                 For Each blockId As acDbServ.ObjectId In blockTable
                     If Not blockId.IsValid OrElse blockId.IsErased OrElse blockId.IsEffectivelyErased Then
                         Continue For
                     End If
 
-                    Dim blockTableRecord As acDbServ.BlockTableRecord = DirectCast(tr.GetObject(blockId, 0, False), acDbServ.BlockTableRecord)
+                    Dim blockTableRecord As acDbServ.BlockTableRecord = DirectCast(tr.GetObject(blockId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTableRecord)
                     If blockTableRecord IsNot Nothing AndAlso blockTableRecord.IsExternalReference Then
                         foundXrefs.Add(blockTableRecord.Id)
                     End If
@@ -983,7 +981,7 @@ Namespace PelneNo
                             ' compare the references with foundXrefs
                             For Each objId As acDbServ.ObjectId In foundXrefs
                                 blockReference = Nothing
-                                blockReference = TryCast(tr.GetObject(entId, 0, False), acDbServ.BlockReference)
+                                blockReference = TryCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockReference)
                                 If blockReference IsNot Nothing AndAlso blockReference.BlockTableRecord = objId Then
                                     If toDeleteEntIds Is Nothing Then
                                         toDeleteEntIds = New List(Of acDbServ.ObjectId)()
@@ -1001,7 +999,7 @@ Namespace PelneNo
                                 Dim toDelete As acDbServ.ObjectId
                                 For i As Integer = 0 To toDeleteEntIds.Count - 1
                                     toDelete = toDeleteEntIds(i)
-                                    ent = DirectCast(trErase.GetObject(toDelete, 1, False), acDbServ.Entity)
+                                    ent = DirectCast(trErase.GetObject(toDelete, acDbServ.OpenMode.ForWrite, False), acDbServ.Entity)
                                     If ent IsNot Nothing Then
                                         ent.Erase()
                                     End If
@@ -1019,10 +1017,10 @@ Namespace PelneNo
                     For Each objId As acDbServ.ObjectId In foundXrefs
                         blockTable1 = Nothing
                         If objId.ObjectClass.Name = RXObject.GetClass(GetType(acDbServ.BlockTable)).Name Then
-                            blockTable1 = DirectCast(objId.GetObject(1, False), acDbServ.BlockTable)
+                            blockTable1 = DirectCast(objId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTable)
                             blockTable1.Erase()
                         ElseIf objId.ObjectClass.Name = RXObject.GetClass(GetType(acDbServ.BlockTableRecord)).Name Then
-                            record = DirectCast(objId.GetObject(1, False), acDbServ.BlockTableRecord)
+                            record = DirectCast(objId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTableRecord)
                             If record IsNot Nothing Then
                                 record.Erase()
                             End If
@@ -1181,7 +1179,7 @@ Namespace PelneNo
             If objId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.UnderlayDefinition)).Name Then
                 ' Each branch runs its own transaction on the database that owns the id.
                 Using acTrans As acDbServ.Transaction = objId.Database.TransactionManager.StartTransaction()
-                    Dim rasterImageDef As acDbServ.UnderlayDefinition = DirectCast(acTrans.GetObject(objId, 0, False), acDbServ.UnderlayDefinition)
+                    Dim rasterImageDef As acDbServ.UnderlayDefinition = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.UnderlayDefinition)
                     If rasterImageDef IsNot Nothing Then
                         fileName = (rasterImageDef.SourceFileName)
                         inUse = False
@@ -1190,7 +1188,7 @@ Namespace PelneNo
                 End Using
             ElseIf objId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.RasterImageDef)).Name Then
                 Using acTrans As acDbServ.Transaction = objId.Database.TransactionManager.StartTransaction()
-                    Dim rasterImageDef As acDbServ.RasterImageDef = DirectCast(acTrans.GetObject(objId, 0, False), acDbServ.RasterImageDef)
+                    Dim rasterImageDef As acDbServ.RasterImageDef = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.RasterImageDef)
                     If rasterImageDef IsNot Nothing Then
                         fileName = (rasterImageDef.SourceFileName)
                         inUse = False
@@ -1199,7 +1197,7 @@ Namespace PelneNo
                 End Using
             ElseIf objId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.DwfDefinition)).Name Then
                 Using acTrans As acDbServ.Transaction = objId.Database.TransactionManager.StartTransaction()
-                    Dim dwfDef As acDbServ.DwfDefinition = DirectCast(acTrans.GetObject(objId, 0, False), acDbServ.DwfDefinition)
+                    Dim dwfDef As acDbServ.DwfDefinition = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.DwfDefinition)
                     If dwfDef IsNot Nothing Then
                         fileName = (dwfDef.SourceFileName)
                         inUse = False
@@ -1208,7 +1206,7 @@ Namespace PelneNo
                 End Using
             ElseIf objId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.PdfDefinition)).Name Then
                 Using acTrans As acDbServ.Transaction = objId.Database.TransactionManager.StartTransaction()
-                    Dim pdfDef As acDbServ.PdfDefinition = DirectCast(acTrans.GetObject(objId, 0, False), acDbServ.PdfDefinition)
+                    Dim pdfDef As acDbServ.PdfDefinition = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.PdfDefinition)
                     If pdfDef IsNot Nothing Then
                         fileName = (pdfDef.SourceFileName)
                         inUse = False
@@ -1232,12 +1230,12 @@ Namespace PelneNo
                 ' parse result.
                 If [Enum].TryParse(toPurgeName, str) Then
                     Using acTrans As acDbServ.Transaction = acApp.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
-                        Dim table As acDbServ.DBDictionary = TryCast(acApp.DocumentManager.MdiActiveDocument.Database.NamedObjectsDictionaryId.GetObject(1, False), acDbServ.DBDictionary)
+                        Dim table As acDbServ.DBDictionary = TryCast(acApp.DocumentManager.MdiActiveDocument.Database.NamedObjectsDictionaryId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.DBDictionary)
                         If table IsNot Nothing Then
                             ' GetAt throws when the named objects dictionary has no
                             ' ACAD_DGNLINESTYLECOMP entry, and that ends in the exception below.
                             Dim ent = table.GetAt("ACAD_DGNLINESTYLECOMP")
-                            Dim xRecord As acDbServ.Xrecord = TryCast(acTrans.GetObject(ent, 1, False), acDbServ.Xrecord)
+                            Dim xRecord As acDbServ.Xrecord = TryCast(acTrans.GetObject(ent, acDbServ.OpenMode.ForWrite, False), acDbServ.Xrecord)
                             Dim resultBuffer As acDbServ.ResultBuffer = xRecord.Data
                             If resultBuffer IsNot Nothing Then
                                 For Each dxfCode As acDbServ.TypedValue In resultBuffer
@@ -1275,7 +1273,7 @@ Namespace PelneNo
                     Dim objId As acDbServ.ObjectId
 
                     For Each objId In objIds
-                        ent = DirectCast(tr.GetObject(objId, 1, False), acDbServ.Entity)
+                        ent = DirectCast(tr.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.Entity)
                         If ent IsNot Nothing Then
                             ent.Erase()
                         End If
@@ -1293,11 +1291,11 @@ Namespace PelneNo
         Private Shared Sub EraseZeroExtentCurves(ByRef acDatabase As acDbServ.Database)
             Try
                 Using tr = acDatabase.TransactionManager.StartTransaction
-                    Dim blockTable As acDbServ.BlockTable = TryCast(tr.GetObject(acDatabase.BlockTableId, 0, False), acDbServ.BlockTable)
+                    Dim blockTable As acDbServ.BlockTable = TryCast(tr.GetObject(acDatabase.BlockTableId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTable)
                     For Each blockId As acDbServ.ObjectId In blockTable
-                        Dim blockRecord As acDbServ.BlockTableRecord = TryCast(tr.GetObject(blockId, 0, False), acDbServ.BlockTableRecord)
+                        Dim blockRecord As acDbServ.BlockTableRecord = TryCast(tr.GetObject(blockId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTableRecord)
                         For Each entId As acDbServ.ObjectId In blockRecord
-                            Dim curve As acDbServ.Curve = TryCast(tr.GetObject(entId, 0, False), acDbServ.Curve)
+                            Dim curve As acDbServ.Curve = TryCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Curve)
                             If curve IsNot Nothing Then
                                 If curve.GeometricExtents.MinPoint = curve.GeometricExtents.MaxPoint Then
                                     tr.GetObject(entId, acDbServ.OpenMode.ForWrite).Erase()
@@ -1334,10 +1332,10 @@ Namespace PelneNo
                     Dim startPt As acGeom.Point3d
                     Dim endPt As acGeom.Point3d
 
-                    Dim pCurve As acDbServ.Curve = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Curve)
+                    Dim pCurve As acDbServ.Curve = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Curve)
 
                     If TypeOf pCurve Is acDbServ.Line Then
-                        Dim pLine As acDbServ.Line = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Line)
+                        Dim pLine As acDbServ.Line = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Line)
                         startPt = pLine.StartPoint
                         endPt = pLine.EndPoint
                         If startPt = endPt Then
@@ -1346,15 +1344,15 @@ Namespace PelneNo
                         Continue For
 
                     ElseIf TypeOf pCurve Is acDbServ.Arc Then
-                        Dim pArc As acDbServ.Arc = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Arc)
+                        Dim pArc As acDbServ.Arc = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Arc)
                         startPt = pArc.StartPoint
                         endPt = pArc.EndPoint
                     ElseIf TypeOf pCurve Is acDbServ.Ellipse Then
-                        Dim pEllipse As acDbServ.Ellipse = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Ellipse)
+                        Dim pEllipse As acDbServ.Ellipse = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Ellipse)
                         startPt = pEllipse.StartPoint
                         endPt = pEllipse.EndPoint
                     ElseIf TypeOf pCurve Is acDbServ.Spline Then
-                        Dim pSpline As acDbServ.Spline = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Spline)
+                        Dim pSpline As acDbServ.Spline = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Spline)
                         startPt = pSpline.StartPoint
                         endPt = pSpline.EndPoint
                         If startPt = endPt Then
@@ -1363,7 +1361,7 @@ Namespace PelneNo
                         Continue For
 
                     ElseIf TypeOf pCurve Is acDbServ.Polyline Then
-                        Dim pPoly As acDbServ.Polyline = TryCast(acTrans.GetObject(objId, 0, False), acDbServ.Polyline)
+                        Dim pPoly As acDbServ.Polyline = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.Polyline)
                         toDeletePts.Clear()
 
                         For j As Integer = 0 To pPoly.NumberOfVertices - 1 ' Checking for Arc between vertexes
@@ -1433,14 +1431,14 @@ Namespace PelneNo
             Dim ent As acDbServ.Entity
 
             Try
-                Dim blockTable As acDbServ.BlockTable = DirectCast(trans.GetObject(idBlockTable, 0, False), acDbServ.BlockTable)
+                Dim blockTable As acDbServ.BlockTable = DirectCast(trans.GetObject(idBlockTable, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTable)
                 For Each id As acDbServ.ObjectId In blockTable
-                    Dim btrBlockTableRecord As acDbServ.BlockTableRecord = DirectCast(trans.GetObject(id, 0, False), acDbServ.BlockTableRecord)
+                    Dim btrBlockTableRecord As acDbServ.BlockTableRecord = DirectCast(trans.GetObject(id, acDbServ.OpenMode.ForRead, False), acDbServ.BlockTableRecord)
                     For Each entId As acDbServ.ObjectId In btrBlockTableRecord
                         If Not entId.IsValid OrElse entId.IsErased OrElse entId.IsEffectivelyErased Then
                             Continue For
                         End If
-                        ent = DirectCast(trans.GetObject(entId, 0, False), acDbServ.Entity)
+                        ent = DirectCast(trans.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
                         If ent.IsNewObject Then
                             Continue For
                         End If
