@@ -437,7 +437,7 @@ Namespace PelneNo
 
             Dim entCount As Integer = 0
             Dim foundLayers As New List(Of acDbServ.ObjectId)()
-            Dim layerOffset As String = "0"
+            Dim layerZeroName As String = "0"
 
             Dim layerIds As acDbServ.ObjectIdCollection = GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.LayerTableRecord)))
             For Each layerId As acDbServ.ObjectId In layerIds
@@ -453,7 +453,7 @@ Namespace PelneNo
                         Continue For
                     End If
 
-                    If layerTableRecord.Name = layerOffset Then
+                    If layerTableRecord.Name = layerZeroName Then
 
                         ' Never delete layer 0
 
@@ -582,12 +582,12 @@ Namespace PelneNo
                 acTrans.Commit()
             End Using
 
-            For Each objId As acDbServ.LinetypeTableRecord In foundLinetypes
+            For Each linetype As acDbServ.LinetypeTableRecord In foundLinetypes
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                     Dim pLinetypeTable As acDbServ.LinetypeTable = TryCast(acTrans.GetObject(acDatabase.LinetypeTableId, acDbServ.OpenMode.ForWrite, False), acDbServ.LinetypeTable)
                     ' Only the Id of the stored wrapper is read. The record is reopened ForWrite
                     ' in this transaction.
-                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(objId.Id, acDbServ.OpenMode.ForWrite, False), acDbServ.LinetypeTableRecord)
+                    Dim pLinetypeTableRecord As acDbServ.LinetypeTableRecord = TryCast(acTrans.GetObject(linetype.Id, acDbServ.OpenMode.ForWrite, False), acDbServ.LinetypeTableRecord)
 
                     Try
                         pLinetypeTableRecord.Erase(True)
@@ -711,10 +711,10 @@ Namespace PelneNo
                         ' Catch then ends the scan of that dictionary, but ids added before it
                         ' stay in the list.
                         For Each entry As acDbServ.DBDictionaryEntry In mlDict
-                            Dim pObj As acDbServ.MLeaderStyle = DirectCast(entry.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.MLeaderStyle)
+                            Dim leaderStyle As acDbServ.MLeaderStyle = DirectCast(entry.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.MLeaderStyle)
                             ' The current style and styles still referenced are never queued.
-                            If pObj.Id <> acDatabase.MLeaderstyle AndAlso pObj.ReferenceCount <= 0 Then
-                                foundMultiLeaderStyle.Add(pObj.Id)
+                            If leaderStyle.Id <> acDatabase.MLeaderstyle AndAlso leaderStyle.ReferenceCount <= 0 Then
+                                foundMultiLeaderStyle.Add(leaderStyle.Id)
                             End If
                         Next
                     Catch
@@ -897,11 +897,11 @@ Namespace PelneNo
                 If sset.Status = acEdit.PromptStatus.OK Then
                     Dim entIds As acDbServ.ObjectId() = sset.Value.GetObjectIds()
                     For Each entId As acDbServ.ObjectId In entIds
-                        Dim firstEntity As acDbServ.Entity = DirectCast(acTrans.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
-                        If firstEntity Is Nothing Then
+                        Dim ent As acDbServ.Entity = DirectCast(acTrans.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
+                        If ent Is Nothing Then
                             Continue For
                         End If
-                        Dim mText = TryCast(firstEntity, acDbServ.MText)
+                        Dim mText = TryCast(ent, acDbServ.MText)
                         If mText Is Nothing Then
                             Continue For
                         End If
@@ -932,19 +932,19 @@ Namespace PelneNo
         End Sub
 
         Private Shared Sub PurgePageSetups(ByRef acDatabase As acDbServ.Database)
-            Using lt As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                Using pd As acDbServ.DBDictionary = TryCast(lt.GetObject(acDatabase.PlotSettingsDictionaryId, acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
+            Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
+                Using plotSettingsDict As acDbServ.DBDictionary = TryCast(tr.GetObject(acDatabase.PlotSettingsDictionaryId, acDbServ.OpenMode.ForRead, False), acDbServ.DBDictionary)
                     ' Do not purge if no Page Setup record exists
-                    If pd Is Nothing Then
+                    If plotSettingsDict Is Nothing Then
                         Return
                     End If
 
-                    For Each de As acDbServ.DBDictionaryEntry In pd
-                        Dim ps As acDbServ.PlotSettings = DirectCast(de.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.PlotSettings)
+                    For Each entry As acDbServ.DBDictionaryEntry In plotSettingsDict
+                        Dim pageSetup As acDbServ.PlotSettings = DirectCast(entry.Value.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.PlotSettings)
                     Next
                 End Using
 
-                lt.Commit()
+                tr.Commit()
             End Using
         End Sub
 
@@ -1012,13 +1012,13 @@ Namespace PelneNo
 
                 ' Also nested in tr, so these erases stand or fall with the outer commit.
                 Using trPurge As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    Dim blockTable1 As acDbServ.BlockTable
+                    Dim table As acDbServ.BlockTable
                     Dim record As acDbServ.BlockTableRecord
                     For Each objId As acDbServ.ObjectId In foundXrefs
-                        blockTable1 = Nothing
+                        table = Nothing
                         If objId.ObjectClass.Name = RXObject.GetClass(GetType(acDbServ.BlockTable)).Name Then
-                            blockTable1 = DirectCast(objId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTable)
-                            blockTable1.Erase()
+                            table = DirectCast(objId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTable)
+                            table.Erase()
                         ElseIf objId.ObjectClass.Name = RXObject.GetClass(GetType(acDbServ.BlockTableRecord)).Name Then
                             record = DirectCast(objId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.BlockTableRecord)
                             If record IsNot Nothing Then
@@ -1179,9 +1179,9 @@ Namespace PelneNo
             If objId.ObjectClass.Name = RXClass.GetClass(GetType(acDbServ.UnderlayDefinition)).Name Then
                 ' Each branch runs its own transaction on the database that owns the id.
                 Using acTrans As acDbServ.Transaction = objId.Database.TransactionManager.StartTransaction()
-                    Dim rasterImageDef As acDbServ.UnderlayDefinition = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.UnderlayDefinition)
-                    If rasterImageDef IsNot Nothing Then
-                        fileName = (rasterImageDef.SourceFileName)
+                    Dim underlayDef As acDbServ.UnderlayDefinition = DirectCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForRead, False), acDbServ.UnderlayDefinition)
+                    If underlayDef IsNot Nothing Then
+                        fileName = (underlayDef.SourceFileName)
                         inUse = False
                     End If
                     acTrans.Commit()
@@ -1220,27 +1220,27 @@ Namespace PelneNo
         Private Shared Sub PurgeObjectsWithMessage(ByVal allObjIds As acDbServ.ObjectIdCollection, ByVal toPurgeName As String)
             ' objIds is the caller's collection, not a copy, so the removals below change it too.
             Dim objIds As acDbServ.ObjectIdCollection = allObjIds
-            Dim str As PurgeItem = PurgeItem.DgnLineStyles
+            Dim parsedItem As PurgeItem = PurgeItem.DgnLineStyles
             Dim lineStyleblockIds As New List(Of acDbServ.ObjectId)()
 
             Try
                 ' The line-style filter runs only when toPurgeName parses as a PurgeItem name or
                 ' number. The texts "pdf(s)", "Dgn(s)", "image(s)" and "dwf(s)" contain
-                ' parentheses and do not parse, so those callers skip it. str only receives the
-                ' parse result.
-                If [Enum].TryParse(toPurgeName, str) Then
+                ' parentheses and do not parse, so those callers skip it. parsedItem only
+                ' receives the parse result.
+                If [Enum].TryParse(toPurgeName, parsedItem) Then
                     Using acTrans As acDbServ.Transaction = acApp.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
-                        Dim table As acDbServ.DBDictionary = TryCast(acApp.DocumentManager.MdiActiveDocument.Database.NamedObjectsDictionaryId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.DBDictionary)
-                        If table IsNot Nothing Then
+                        Dim namedObjectsDict As acDbServ.DBDictionary = TryCast(acApp.DocumentManager.MdiActiveDocument.Database.NamedObjectsDictionaryId.GetObject(acDbServ.OpenMode.ForWrite, False), acDbServ.DBDictionary)
+                        If namedObjectsDict IsNot Nothing Then
                             ' GetAt throws when the named objects dictionary has no
                             ' ACAD_DGNLINESTYLECOMP entry, and that ends in the exception below.
-                            Dim ent = table.GetAt("ACAD_DGNLINESTYLECOMP")
+                            Dim ent = namedObjectsDict.GetAt("ACAD_DGNLINESTYLECOMP")
                             Dim xRecord As acDbServ.Xrecord = TryCast(acTrans.GetObject(ent, acDbServ.OpenMode.ForWrite, False), acDbServ.Xrecord)
                             Dim resultBuffer As acDbServ.ResultBuffer = xRecord.Data
                             If resultBuffer IsNot Nothing Then
-                                For Each dxfCode As acDbServ.TypedValue In resultBuffer
-                                    If dxfCode.TypeCode = CInt(acDbServ.DxfCode.HardPointerId) Then
-                                        lineStyleblockIds.Add(DirectCast(dxfCode.Value, acDbServ.ObjectId))
+                                For Each tv As acDbServ.TypedValue In resultBuffer
+                                    If tv.TypeCode = CInt(acDbServ.DxfCode.HardPointerId) Then
+                                        lineStyleblockIds.Add(DirectCast(tv.Value, acDbServ.ObjectId))
                                     End If
                                 Next
                             End If
@@ -1249,8 +1249,8 @@ Namespace PelneNo
                     End Using
 
                     If lineStyleblockIds IsNot Nothing Then
-                        For Each t As acDbServ.ObjectId In lineStyleblockIds
-                            objIds.Remove(t)
+                        For Each lineStyleId As acDbServ.ObjectId In lineStyleblockIds
+                            objIds.Remove(lineStyleId)
                         Next
                     End If
                 End If
@@ -1323,8 +1323,8 @@ Namespace PelneNo
         Public Shared Sub ZeroLengthCurves(ByRef acDatabase As acDbServ.Database)
             Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 Dim loopIds As New List(Of acDbServ.ObjectId)()
-                Dim indexes As New List(Of Integer)()
-                Dim dummyData As New acGeom.Point3dCollection()
+                Dim startRepeatCounts As New List(Of Integer)()
+                Dim arcStartPts As New acGeom.Point3dCollection()
                 Dim toDeletePts As New acGeom.Point3dCollection()
 
                 Dim objId As acDbServ.ObjectId
@@ -1368,7 +1368,7 @@ Namespace PelneNo
                             If pPoly.GetBulgeAt(j) = 0.0 Then
                                 Continue For
                             End If
-                            dummyData.Add(pPoly.GetPoint3dAt(j))
+                            arcStartPts.Add(pPoly.GetPoint3dAt(j))
                         Next
 
                         ' Only neighbouring vertices are compared. A vertex that repeats further
@@ -1391,7 +1391,7 @@ Namespace PelneNo
                             Continue For
                         End If
 
-                        Dim nSz As Integer = 0
+                        Dim startRepeats As Integer = 0
 
                         ' Walks backward so RemoveAt does not shift the indexes still to be
                         ' visited.
@@ -1400,20 +1400,20 @@ Namespace PelneNo
                                 Continue For
                             End If
                             toDeletePts.RemoveAt(j)
-                            nSz = nSz + 1
+                            startRepeats = startRepeats + 1
                         Next
 
                         ' AndAlso binds tighter than OrElse, so this reads A OrElse (B AndAlso C).
                         ' Three vertices all at P give two equal pairs, so P is added twice, start
-                        ' equals end and nSz = 2 = 3 - 1, and the polyline is erased. A one-vertex
-                        ' polyline has no pairs, its start and end are the same vertex and nSz =
-                        ' 0, so it is erased as well.
-                        If pPoly.NumberOfVertices - 1 = nSz OrElse pPoly.NumberOfVertices = 1 AndAlso nSz = 0 Then
+                        ' equals end and startRepeats = 2 = 3 - 1, and the polyline is erased. A
+                        ' one-vertex polyline has no pairs, its start and end are the same vertex and
+                        ' startRepeats = 0, so it is erased as well.
+                        If pPoly.NumberOfVertices - 1 = startRepeats OrElse pPoly.NumberOfVertices = 1 AndAlso startRepeats = 0 Then
                             acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite).Erase()
 
-                        ElseIf nSz > 0 AndAlso Not loopIds.Contains(objId) Then
+                        ElseIf startRepeats > 0 AndAlso Not loopIds.Contains(objId) Then
                             loopIds.Add(objId)
-                            indexes.Add(nSz)
+                            startRepeatCounts.Add(startRepeats)
                         End If
                     End If
                 Next
