@@ -653,10 +653,9 @@ Namespace PelneNo
 
                     For Each entry As acDbServ.DBDictionaryEntry In lineStylesDict
                         Dim xRec As acDbServ.Xrecord = TryCast(acTrans.GetObject(entry.Value, acDbServ.OpenMode.ForRead, False), acDbServ.Xrecord)
-                        Dim rb As acDbServ.ResultBuffer = xRec.Data
                         ' Expects at least three typed values, with an ObjectId in the third. A
                         ' shorter buffer throws IndexOutOfRangeException.
-                        Dim styleId As acDbServ.ObjectId = rb.AsArray()(2).Value
+                        Dim styleId As acDbServ.ObjectId = xRec.Data.AsArray()(2).Value
 
                         ' Check the entities' lineStyleIds is this style
                         Dim style As acDbServ.LinetypeTableRecord = DirectCast(styleId.GetObject(acDbServ.OpenMode.ForRead, False), acDbServ.LinetypeTableRecord)
@@ -822,8 +821,6 @@ Namespace PelneNo
             Dim pTextStyleTableRecord As acDbServ.TextStyleTableRecord
             For Each objId As acDbServ.ObjectId In foundTextStyles
                 Using acTrans As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
-                    pTextStyleTable = Nothing
-                    pTextStyleTableRecord = Nothing
                     pTextStyleTableRecord = TryCast(acTrans.GetObject(objId, acDbServ.OpenMode.ForWrite, False), acDbServ.TextStyleTableRecord)
                     pTextStyleTable = TryCast(acTrans.GetObject(acDatabase.TextStyleTableId, acDbServ.OpenMode.ForWrite, False), acDbServ.TextStyleTable)
                     Try
@@ -980,7 +977,6 @@ Namespace PelneNo
                             Dim blockReference As acDbServ.BlockReference
                             ' compare the references with foundXrefs
                             For Each objId As acDbServ.ObjectId In foundXrefs
-                                blockReference = Nothing
                                 blockReference = TryCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.BlockReference)
                                 If blockReference IsNot Nothing AndAlso blockReference.BlockTableRecord = objId Then
                                     If toDeleteEntIds Is Nothing Then
@@ -996,10 +992,8 @@ Namespace PelneNo
                             ' outer tr commits at the end of the method.
                             Using trErase As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                                 Dim ent As acDbServ.Entity
-                                Dim toDelete As acDbServ.ObjectId
                                 For i As Integer = 0 To toDeleteEntIds.Count - 1
-                                    toDelete = toDeleteEntIds(i)
-                                    ent = DirectCast(trErase.GetObject(toDelete, acDbServ.OpenMode.ForWrite, False), acDbServ.Entity)
+                                    ent = DirectCast(trErase.GetObject(toDeleteEntIds(i), acDbServ.OpenMode.ForWrite, False), acDbServ.Entity)
                                     If ent IsNot Nothing Then
                                         ent.Erase()
                                     End If
@@ -1217,9 +1211,8 @@ Namespace PelneNo
             Return fileName
         End Function
 
-        Private Shared Sub PurgeObjectsWithMessage(ByVal allObjIds As acDbServ.ObjectIdCollection, ByVal toPurgeName As String)
+        Private Shared Sub PurgeObjectsWithMessage(ByVal objIds As acDbServ.ObjectIdCollection, ByVal toPurgeName As String)
             ' objIds is the caller's collection, not a copy, so the removals below change it too.
-            Dim objIds As acDbServ.ObjectIdCollection = allObjIds
             Dim parsedItem As PurgeItem = PurgeItem.DgnLineStyles
             Dim lineStyleblockIds As New List(Of acDbServ.ObjectId)()
 
@@ -1234,8 +1227,7 @@ Namespace PelneNo
                         If namedObjectsDict IsNot Nothing Then
                             ' GetAt throws when the named objects dictionary has no
                             ' ACAD_DGNLINESTYLECOMP entry, and that ends in the exception below.
-                            Dim ent = namedObjectsDict.GetAt("ACAD_DGNLINESTYLECOMP")
-                            Dim xRecord As acDbServ.Xrecord = TryCast(acTrans.GetObject(ent, acDbServ.OpenMode.ForWrite, False), acDbServ.Xrecord)
+                            Dim xRecord As acDbServ.Xrecord = TryCast(acTrans.GetObject(namedObjectsDict.GetAt("ACAD_DGNLINESTYLECOMP"), acDbServ.OpenMode.ForWrite, False), acDbServ.Xrecord)
                             Dim resultBuffer As acDbServ.ResultBuffer = xRecord.Data
                             If resultBuffer IsNot Nothing Then
                                 For Each tv As acDbServ.TypedValue In resultBuffer
