@@ -55,8 +55,6 @@ Public Class ColorListBox
         ' Index is -1 when there is nothing to draw, as in an empty list.
         If e.Index >= 0 Then
 
-            Dim intTextGap As Int32 = e.Bounds.Height \ 6
-
             Dim entry As New ColorMember(CType(lstColor.Items(e.Index), ColorMember).Text, CType(lstColor.Items(e.Index), ColorMember).Index)
 
             ' Index must fit in a Short for CShort, or an OverflowException is thrown.

@@ -59,7 +59,7 @@ Public Class DimArrowheads
             'Draw number corresponding to mtext symbol.
             gMain.DrawString(ArrowheadNames(CInt(lstArrowHead.Items(e.Index))), SymbolFont, Brushes.Black, 13, e.Bounds.Y + 1)
 
-            gMain.DrawString(CStr(lstArrowHead.Items(e.Index)), NameFont, Brushes.Black, 120, e.Bounds.Y + 0)
+            gMain.DrawString(CStr(lstArrowHead.Items(e.Index)), NameFont, Brushes.Black, 120, e.Bounds.Y)
         End Using
 
     End Sub

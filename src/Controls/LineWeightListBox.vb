@@ -57,7 +57,6 @@ Public Class LineWeightListBox
         ' A weight enum value of 0 gives nBigHeight 1 and an item height of CInt(120.85) = 121
         ' pixels.
         Dim nHeight As Integer = CInt(59.1 + ((114 - 59.1) * (nBigHeight / 0.88899999999999)))
-        e.ItemWidth = e.ItemWidth
         e.ItemHeight = nHeight
     End Sub
 
