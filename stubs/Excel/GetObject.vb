@@ -3,7 +3,7 @@
 ' Microsoft.VisualBasic import wherever the stand-in is referenced.
 Public Module ExcelStandInBinding
 
-    ''' <summary>The workbook stored in sPathName (an .xlsx file).</summary>
+    ''' <summary>The workbook stored in PathName (an .xlsx file).</summary>
     Public Function GetObject(ByVal PathName As String) As Object
         Return New Microsoft.Office.Interop.Excel.Workbook(PathName)
     End Function
