@@ -48,10 +48,5 @@ Public Class HatchPatternPreview
         ReDraw()
     End Sub
 
-    Private Shared Function InlineAssignHelper(Of T)(ByRef target As T, ByVal value As T) As T
-        target = value
-        Return value
-    End Function
-
 End Class
 End Namespace
