@@ -199,6 +199,10 @@ Namespace PelneNo
             Dim foundRegisterdApplications As New List(Of String)()
             Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
                 Dim regAppTable As acDbServ.RegAppTable = TryCast(tr.GetObject(acDatabase.RegAppTableId, acDbServ.OpenMode.ForRead), acDbServ.RegAppTable)
+                ' The entities of every block record of acDatabase, layouts and block definitions
+                ' alike, are read once and checked for each registered application.
+                Dim entIds As New acDbServ.ObjectIdCollection()
+                AllEntityIds(entIds, acDatabase, tr)
 
                 toDeleteRegAppId = Nothing
                 For Each regAppId As acDbServ.ObjectId In regAppTable
@@ -215,11 +219,6 @@ Namespace PelneNo
                     End If
 
                     Dim regAppUsed As Boolean = False
-                    ' The entities of every block record of acDatabase, layouts and block
-                    ' definitions alike, are read. This runs once per registered application, so
-                    ' the cost grows with applications times entities.
-                    Dim entIds As New acDbServ.ObjectIdCollection()
-                    AllEntityIds(entIds, acDatabase, tr)
                     If entIds.Count > 0 Then
                         For Each entId As acDbServ.ObjectId In entIds
                             Dim ent As acDbServ.Entity = DirectCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
@@ -440,6 +439,13 @@ Namespace PelneNo
             Dim layerZeroName As String = "0"
 
             Dim layerIds As acDbServ.ObjectIdCollection = GetObjectsOfType(acDatabase, RXClass.GetClass(GetType(acDbServ.LayerTableRecord)))
+            ' The entities of every block record, layouts and block definitions alike, are read
+            ' once and checked for each layer.
+            Dim entIds As New acDbServ.ObjectIdCollection()
+            Using tr As acDbServ.Transaction = acDatabase.TransactionManager.StartTransaction()
+                AllEntityIds(entIds, acDatabase, tr)
+                tr.Commit()
+            End Using
             For Each layerId As acDbServ.ObjectId In layerIds
                 ' Leaving this Using through Continue For disposes the read-only transaction
                 ' without a commit, which only drops the read.
@@ -463,8 +469,6 @@ Namespace PelneNo
                     ' A layer counts as used as soon as one entity of any block record, layouts and
                     ' block definitions alike, sits on it.
                     entCount = 0
-                    Dim entIds As New acDbServ.ObjectIdCollection()
-                    AllEntityIds(entIds, acDatabase, tr)
                     If entIds.Count > 0 Then
                         For Each entId As acDbServ.ObjectId In entIds
                             Dim ent As acDbServ.Entity = DirectCast(tr.GetObject(entId, acDbServ.OpenMode.ForRead, False), acDbServ.Entity)
